@@ -120,7 +120,7 @@ Public Class CombinedResults
         Dim LinkedImagesCell As TableCell
         Dim MarkCell As TableCell
         Dim LineupCell As TableCell
-        Dim rowImage As PMSearchCDB.clsImageDisplay
+        Dim rowImage As clsImageDisplay
         Dim ImageCell As Image
         Dim LinkedDBList As clsDBList
         Dim Score As String
@@ -158,7 +158,7 @@ Public Class CombinedResults
                 cellStatus.Text = m_ResultList.DisplayPosition & " of " & m_ResultList.Count()
             End If
 
-            rowImage = New PMSearchCDB.clsImageDisplay
+            rowImage = New clsImageDisplay
             With rowImage
                 .DSN = CType(Me.Session("DSN"), String)
                 .DBUserName = CType(Me.Session("DBUserName"), String)

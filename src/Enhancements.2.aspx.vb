@@ -15,7 +15,7 @@ Imports PMObjCollDB.clsPMObjCollDB
 ''' Purpose: Checks if enhancement finished
 ''' </summary>
 Partial Public Class Enhancements
-    Inherits FacialRecognition.clsBasePage
+    Inherits Global.FacialRecognition.clsBasePage
 
     ''' <summary>
     ''' Holds the message from the last failed status check; Page_Load copies it into lblError when

@@ -10,7 +10,7 @@ Imports PMSearchModesDB.clsSearchMode
 Imports PMLinkDB.clsPMLinkDB
 
 Partial Public Class FaceCrop
-    Inherits FacialRecognition.clsBasePage
+    Inherits Global.FacialRecognition.clsBasePage
 
     Dim m_LastError As String
 
@@ -152,8 +152,8 @@ Partial Public Class FaceCrop
         SessionRetrieveSM_ID = ""
 
         If (Session.Item("SearchMode") Is Nothing = False) Then
-            Dim lObj As PMSearchModesDB.clsSearchMode
-            lObj = CType(Session.Item("SearchMode"), PMSearchModesDB.clsSearchMode)
+            Dim lObj As clsSearchMode
+            lObj = CType(Session.Item("SearchMode"), clsSearchMode)
             If (lObj.SM_ID <> "") Then
                 SessionRetrieveSM_ID = lObj.SM_ID
             Else

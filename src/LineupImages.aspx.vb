@@ -46,9 +46,9 @@ Partial Class LineupImages
         Dim TblHgt As Integer
         Dim TblWidth As Integer
         Dim TranslatedText As String
-        Dim LineupPanelInfo As PMFRDB.clsLineupPanelInfo
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim LineupPanelInfo As clsLineupPanelInfo
+        Dim SearchMode As clsSearchMode
+        Dim UserPref As clsUserPref
         Dim ErrorMsg As String
 
         'make sure the session is still good
@@ -91,7 +91,7 @@ Partial Class LineupImages
                 'but do not display additional images until
                 'the NEXT and PREV paging buttons are pushed.
                 If Session("SearchMode") IsNot Nothing Then
-                    SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+                    SearchMode = CType(Session("SearchMode"), clsSearchMode)
 
                     If SearchMode.ModeDesc <> "" Then
                         lblModeDesc.Text = SearchMode.ModeDesc
@@ -121,9 +121,9 @@ Partial Class LineupImages
                 'Also need the user preferences to know what
                 'size thumbnails they want to see
                 If Session("User_Preferences") IsNot Nothing Then
-                    UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+                    UserPref = CType(Session("User_Preferences"), clsUserPref)
                 Else
-                    UserPref = New PMUserPrefDB.clsUserPref
+                    UserPref = New clsUserPref
                     Session("User_Preferences") = UserPref
                 End If
 
@@ -134,7 +134,7 @@ Partial Class LineupImages
                 'do not search again, just display what was in here
                 'before.
                 If Session("LineupPanelInfo") IsNot Nothing Then
-                    LineupPanelInfo = CType(Session("LineupPanelInfo"), PMFRDB.clsLineupPanelInfo)
+                    LineupPanelInfo = CType(Session("LineupPanelInfo"), clsLineupPanelInfo)
 
                     'This is a fresh post page, so save what we
                     'had on the last page and use the NEXT and Prev buttons
@@ -157,9 +157,9 @@ Partial Class LineupImages
                         'Get the images that are in the Lineup and insert them into the
                         'correct place in the Lineup Collection.
                         If txtLineupImagesInfo.Value.ToString() <> "" Then
-                            Dim SearchMode2 As PMSearchModesDB.clsSearchMode
+                            Dim SearchMode2 As clsSearchMode
                             If Session("SearchMode") IsNot Nothing Then
-                                SearchMode2 = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+                                SearchMode2 = CType(Session("SearchMode"), clsSearchMode)
                             Else
                                 SearchMode2 = Nothing
                             End If
@@ -175,7 +175,7 @@ Partial Class LineupImages
                         txtLineupImagesInfo.Value = ""
                     End If
                 Else
-                    LineupPanelInfo = New PMFRDB.clsLineupPanelInfo()
+                    LineupPanelInfo = New clsLineupPanelInfo()
 
 
                     'This is a fresh post page, so we need to run the search
@@ -214,8 +214,8 @@ Partial Class LineupImages
                 If Session("SearchMode") IsNot Nothing Then
                     'Save the search mode in the form to check for paging limits
                     'This one will use the latest collection.
-                    Dim SearchMode2 As PMSearchModesDB.clsSearchMode
-                    SearchMode2 = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+                    Dim SearchMode2 As clsSearchMode
+                    SearchMode2 = CType(Session("SearchMode"), clsSearchMode)
 
                     ' A single-image search mode overrides the user's grid size. The same override
                     ' is repeated wherever a panel is built (GetImagePage, DisplayImages,
@@ -291,7 +291,7 @@ Partial Class LineupImages
     ''' </summary>
     Private Function DisableButtons(ByVal PanelInfo As clsLineupPanelInfo) As Integer
 
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
+        Dim SearchMode As clsSearchMode
         Dim UserRights As clsUserRights
         Dim LineupStatus As Integer
         Dim retval As Integer
@@ -301,7 +301,7 @@ Partial Class LineupImages
 
         'Get the user preferences and search mode for this Records screen
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
         Else
             Set_Error("Unable to retrieve search mode information.")
             Return 1
@@ -424,8 +424,8 @@ ErrorHandler:
     ''' </summary>
     Private Function Fill_Hidden_Values() As Integer
 
-        Dim UserPref As PMUserPrefDB.clsUserPref
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
+        Dim UserPref As clsUserPref
+        Dim SearchMode As clsSearchMode
         Dim UserRights As clsUserRights
 
         On Error GoTo ErrorHandler
@@ -435,7 +435,7 @@ ErrorHandler:
         'Save the search mode in the form to check for paging limits
         'This one will use the latest collection.
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
         Else
             Set_Error("Unable to retrieve search mode information.")
             Return 1
@@ -444,7 +444,7 @@ ErrorHandler:
         'Also need the user preferences to know what
         'size thumbnails they want to see
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve user preferences.")
             Return 1
@@ -564,8 +564,8 @@ ErrorHandler:
         Dim Stop1 As Integer
         Dim Cols As Integer
         Dim Rows As Integer
-        Dim LineupImage As PMFRDB.clsLineupImage
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim LineupImage As clsLineupImage
+        Dim UserPref As clsUserPref
         Dim LineupPanelInfo As clsLineupPanelInfo
 
         On Error GoTo ErrorHandler
@@ -575,9 +575,9 @@ ErrorHandler:
         'Also need the user preferences to know what
         'size thumbnails they want to see
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
-            UserPref = New PMUserPrefDB.clsUserPref
+            UserPref = New clsUserPref
             Session("User_Preferences") = UserPref
         End If
 
@@ -599,8 +599,8 @@ ErrorHandler:
             LineupPanelInfo.ImageCollection = New Collection()
 
             If Session("SearchMode") IsNot Nothing Then
-                Dim SearchMode As PMSearchModesDB.clsSearchMode
-                SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+                Dim SearchMode As clsSearchMode
+                SearchMode = CType(Session("SearchMode"), clsSearchMode)
                 If SearchMode.LineupSize = 1 Then
                     LineupPanelInfo.TableDef.Rows = SearchMode.LineupRows
                     LineupPanelInfo.TableDef.Cols = SearchMode.LineupCols
@@ -633,10 +633,10 @@ ErrorHandler:
             ' LineupImage as Nothing, and the slot is then filled with a blank image. So every
             ' page always holds exactly Rows * Cols entries, whatever the collection holds.
             On Error Resume Next
-            LineupImage = CType(LineupPanelInfo.ImageCollection(CStr(Total)), PMFRDB.clsLineupImage)
+            LineupImage = CType(LineupPanelInfo.ImageCollection(CStr(Total)), clsLineupImage)
             On Error GoTo ErrorHandler
             If LineupImage Is Nothing Then
-                LineupImage = New PMFRDB.clsLineupImage
+                LineupImage = New clsLineupImage
             End If
 
             ' Entries keep their absolute position as the key, so the table builder sees the same
@@ -675,9 +675,9 @@ ErrorHandler:
 
         Dim retval As Integer
         Dim Comment As String
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim UserPref As clsUserPref
         Dim UserRights As clsUserRights
-        Dim LineupPanelInfo As PMFRDB.clsLineupPanelInfo
+        Dim LineupPanelInfo As clsLineupPanelInfo
         Dim IPAddress As String
 
         On Error GoTo ErrorHandler
@@ -687,7 +687,7 @@ ErrorHandler:
         'Also need the user preferences to know what
         'size thumbnails they want to see
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Return 1
@@ -703,9 +703,9 @@ ErrorHandler:
         End If
 
         If Session("LineupPanelInfo") IsNot Nothing Then
-            LineupPanelInfo = CType(Session("LineupPanelInfo"), PMFRDB.clsLineupPanelInfo)
+            LineupPanelInfo = CType(Session("LineupPanelInfo"), clsLineupPanelInfo)
         Else
-            LineupPanelInfo = New PMFRDB.clsLineupPanelInfo
+            LineupPanelInfo = New clsLineupPanelInfo
             LineupPanelInfo.TableDef = New clsImageTableDef
             LineupPanelInfo.TableDef.ImageTable = tblImages
             LineupPanelInfo.TableDef.Panel = "Lineup"
@@ -714,8 +714,8 @@ ErrorHandler:
             Me.Session.Add("LineupPanelInfo", LineupPanelInfo)
         End If
         If Session("SearchMode") IsNot Nothing Then
-            Dim SearchMode As PMSearchModesDB.clsSearchMode
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            Dim SearchMode As clsSearchMode
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
             If SearchMode.LineupSize = 1 Then
                 LineupPanelInfo.TableDef.Rows = SearchMode.LineupRows
                 LineupPanelInfo.TableDef.Cols = SearchMode.LineupCols
@@ -789,13 +789,13 @@ ErrorHandler:
 
         Dim retval As Integer
         Dim LineupPanelInfo As clsLineupPanelInfo
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim SearchMode As clsSearchMode
+        Dim UserPref As clsUserPref
         Dim ErrorMsg As String
 
         'Get the user preferences
         If (Session("User_Preferences")) IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Exit Sub
@@ -804,7 +804,7 @@ ErrorHandler:
         'Save the search mode in the form to check for paging limits
         'This one will use the latest collection.
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
         Else
             SearchMode = Nothing
         End If
@@ -860,8 +860,8 @@ ErrorHandler:
 
 
         Dim LineupPanelInfo As clsLineupPanelInfo
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim SearchMode As clsSearchMode
+        Dim UserPref As clsUserPref
         Dim retval As Integer
         Dim SearchID As Integer
         Dim SM_ID As String
@@ -873,7 +873,7 @@ ErrorHandler:
 
         'Get the user preferences
         If (Session("User_Preferences")) IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Exit Sub
@@ -883,7 +883,7 @@ ErrorHandler:
         'Save the search mode in the form to check for the Save Lineup
         'info for the history records
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
             ' With no search mode, "0" is saved as the mode ID.
             SM_ID = SearchMode.SM_ID
         Else
@@ -1081,13 +1081,13 @@ ErrorHandler:
 
         Dim retval As Integer
         Dim LineupPanelInfo As clsLineupPanelInfo
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim SearchMode As clsSearchMode
+        Dim UserPref As clsUserPref
         Dim ErrorMsg As String
 
         'Get the user preferences
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Exit Sub
@@ -1096,7 +1096,7 @@ ErrorHandler:
         'Save the search mode in the form to check for paging limits
         'This one will use the latest collection.
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
         Else
             SearchMode = Nothing
         End If
@@ -1158,13 +1158,13 @@ ErrorHandler:
 
         Dim retval As Integer
         Dim LineupPanelInfo As clsLineupPanelInfo
-        Dim SearchMode As PMSearchModesDB.clsSearchMode
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim SearchMode As clsSearchMode
+        Dim UserPref As clsUserPref
         Dim ErrorMsg As String
 
         'Get the user preferences
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Exit Sub
@@ -1173,7 +1173,7 @@ ErrorHandler:
         'Save the search mode in the form to check for paging limits
         'This one will use the latest collection.
         If Session("SearchMode") IsNot Nothing Then
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
         Else
             SearchMode = Nothing
         End If
@@ -1237,7 +1237,7 @@ ErrorHandler:
         Dim Last As Integer
         Dim i As Integer
         Dim cnt As Integer
-        Dim LineupImage As PMFRDB.clsLineupImage
+        Dim LineupImage As clsLineupImage
         On Error GoTo ErrorHandler
 
         Calculate_LineupLastPage = 1
@@ -1319,7 +1319,7 @@ ErrorHandler:
     Private Function Delete_Lineup(ByRef PanelInfo As clsLineupPanelInfo) As Integer
 
         Dim retval As Integer
-        Dim UserPref As PMUserPrefDB.clsUserPref
+        Dim UserPref As clsUserPref
         Dim ErrorMsg As String
         Dim Recore As String
 
@@ -1338,7 +1338,7 @@ ErrorHandler:
         'We can assume that it will actually use the Rows and Cols properties.
         ' It will only use this object's properties to determine where the images
         If Session("User_Preferences") IsNot Nothing Then
-            UserPref = CType(Session("User_Preferences"), PMUserPrefDB.clsUserPref)
+            UserPref = CType(Session("User_Preferences"), clsUserPref)
         Else
             Set_Error("Unable to retrieve User Preferences.")
             Exit Function
@@ -1357,8 +1357,8 @@ ErrorHandler:
         PanelInfo.ImageCollection = New Collection()
 
         If Session("SearchMode") IsNot Nothing Then
-            Dim SearchMode As PMSearchModesDB.clsSearchMode
-            SearchMode = CType(Session("SearchMode"), PMSearchModesDB.clsSearchMode)
+            Dim SearchMode As clsSearchMode
+            SearchMode = CType(Session("SearchMode"), clsSearchMode)
             If SearchMode.LineupSize = 1 Then
                 PanelInfo.TableDef.Rows = SearchMode.LineupRows
                 PanelInfo.TableDef.Cols = SearchMode.LineupCols
@@ -1435,8 +1435,8 @@ ErrorHandler:
     ''' </summary>
     Private Function StoreManipulatedOIDs() As Integer
 
-        Dim LineupPanelInfo As PMFRDB.clsLineupPanelInfo
-        Dim LineupImage As PMFRDB.clsLineupImage
+        Dim LineupPanelInfo As clsLineupPanelInfo
+        Dim LineupImage As clsLineupImage
         Dim cnt As Integer
         Dim ManipulatedOIDs As Collection
 
@@ -1457,7 +1457,7 @@ ErrorHandler:
         LineupPanelInfo = CType(Session("LineupPanelInfo"), clsLineupPanelInfo)
 
         For cnt = 1 To LineupPanelInfo.ImageCollection.Count
-            LineupImage = CType(LineupPanelInfo.ImageCollection.Item(cnt), PMFRDB.clsLineupImage)
+            LineupImage = CType(LineupPanelInfo.ImageCollection.Item(cnt), clsLineupImage)
             'For FR on LINEUP, if an old FR image was replaced by a man manip,
             'you need a new OI_ID tagged to that collection.
 

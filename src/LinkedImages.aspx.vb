@@ -478,13 +478,13 @@ Public Class LinkedImages
                     CompareCellImages.Text = "<a target=""_top"" href=""SideBySideOne.aspx?SS_ID=" & Server.UrlEncode(txtSS_ID.Value) &
                       "&FP_ID=" & Server.UrlEncode(txtFP_ID.Value) &
                       "&DF_ID=" & Server.UrlEncode(txtDF_ID.Value) &
-                      "&O_ID=" & PhotoManagerCommon.modGUID.StripBrackets(CurrentResult.O_ID) &
+                      "&O_ID=" & modGUID.StripBrackets(CurrentResult.O_ID) &
                       """>Compare</a>"
                 Else
                     CompareCellImages.Text = "<a target=""_top"" href=""Compare.aspx?SS_ID=" & Server.UrlEncode(txtSS_ID.Value) &
                       "&FP_ID=" & Server.UrlEncode(txtFP_ID.Value) &
                       "&DF_ID=" & Server.UrlEncode(txtDF_ID.Value) &
-                      "&O_ID=" & PhotoManagerCommon.modGUID.StripBrackets(CurrentResult.O_ID) &
+                      "&O_ID=" & modGUID.StripBrackets(CurrentResult.O_ID) &
                       """>Compare</a>"
                 End If
 
@@ -496,7 +496,7 @@ Public Class LinkedImages
                     ChartCellImages.Text = "<a target=""_top"" href=""Chart.aspx?SS_ID=" & Server.UrlEncode(txtSS_ID.Value) &
                             "&FP_ID=" & Server.UrlEncode(txtFP_ID.Value) &
                             "&DF_ID=" & Server.UrlEncode(txtDF_ID.Value) &
-                            "&O_ID=" & PhotoManagerCommon.modGUID.StripBrackets(CurrentResult.O_ID) &
+                            "&O_ID=" & modGUID.StripBrackets(CurrentResult.O_ID) &
                             """>Chart Compare</a>"
                 End If
 
@@ -504,8 +504,8 @@ Public Class LinkedImages
                 ' Without them only the compare and chart links can appear.
                 If ((Len(CurrentResult.R_ID) > 0) And (Len(CurrentResult.D_ID) > 0)) Then
                     DataImageCellImages.Text = "<a target=""_top"" href=""DataImage.aspx?R_ID=" &
-                                    PhotoManagerCommon.modGUID.StripBrackets(CurrentResult.R_ID) &
-                                    "&D_ID=" & PhotoManagerCommon.modGUID.StripBrackets(CurrentResult.D_ID) &
+                                    modGUID.StripBrackets(CurrentResult.R_ID) &
+                                    "&D_ID=" & modGUID.StripBrackets(CurrentResult.D_ID) &
                                     """>Data and Images</a>"
 
                     If (Session("ReadOnly") = True) Then
@@ -1012,11 +1012,11 @@ ErrorHandler:
     Private Sub RememberLinkedList()
         Dim FP_ID As String
         Dim WorkDF_ID As String
-        Dim SessionState As PhotoManager.clsSession
-        Dim Probes As PhotoManager.clsProbeList
+        Dim SessionState As clsSession
+        Dim Probes As clsProbeList
         Dim CurrentProbe As clsProbe
-        Dim DataFilterList As PhotoManager.clsDataFilterList
-        Dim CurrentDataFilter As PhotoManager.clsDataFilter
+        Dim DataFilterList As clsDataFilterList
+        Dim CurrentDataFilter As clsDataFilter
         Dim SS_ID As String
 
         If (Session("SessionState") Is Nothing) Then
@@ -1027,7 +1027,7 @@ ErrorHandler:
 
         If txtType.Value = "CombinedResults" Then
             SS_ID = SessionState.SS_ID
-            SS_ID = PhotoManagerCommon.modGUID.StripBrackets(SS_ID)
+            SS_ID = modGUID.StripBrackets(SS_ID)
 
             ' Saved only when the page belongs to the current session state's SS_ID, compared
             ' without brackets.

@@ -181,7 +181,7 @@ LocalError:
         Return 1
     End Function
 
-    Private Function TransformXMLLayout(ByVal XMLLayout As String, ByVal DBLevel As FacialRecognition.clsDBLevel, ByVal ScreenType As String, ByVal D_ID As String, ByVal R_ID As String) As String
+    Private Function TransformXMLLayout(ByVal XMLLayout As String, ByVal DBLevel As Global.FacialRecognition.clsDBLevel, ByVal ScreenType As String, ByVal D_ID As String, ByVal R_ID As String) As String
 
         On Error GoTo LocalError
 
@@ -269,7 +269,7 @@ LocalError:
         Return FinalFormat
     End Function
 
-    Private Function Retrieve_SearchXML(ByVal DBLevel As FacialRecognition.clsDBLevel, ByVal ScreenType As String, ByVal D_ID As String, ByVal R_ID As String, ByRef XMLDoc As XmlDocument) As Integer
+    Private Function Retrieve_SearchXML(ByVal DBLevel As Global.FacialRecognition.clsDBLevel, ByVal ScreenType As String, ByVal D_ID As String, ByVal R_ID As String, ByRef XMLDoc As XmlDocument) As Integer
 
         On Error GoTo LocalError
 

@@ -1735,7 +1735,7 @@ lRetrieveImageByO_ID:
         Exit Function
 
     End Function
-    Public Sub ConvertImageDataToString(ByVal Image() As Byte,
+    Private Sub ConvertImageDataToString(ByVal Image() As Byte,
                                         ByRef BinaryImageData As String)
 
         ' This subroutine will convert the image binary data to string
@@ -2170,7 +2170,7 @@ lRetrieveLineupByOC_ID:
 
     End Function
 
-    Public Sub ConvertImageDataToByte(ByVal BinaryImageData As String,
+    Private Sub ConvertImageDataToByte(ByVal BinaryImageData As String,
                                         ByRef Image() As Byte)
 
         ' This subroutine will convert the image binary data to byte

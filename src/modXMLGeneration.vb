@@ -142,10 +142,10 @@ EventExit:
 
         Const FUNCTION_NAME As String = "GetR_IDList"
 
-        Dim Nodelist As Xml.XmlNodeList
+        Dim Nodelist As XmlNodeList
         Dim j As Integer
 
-        Dim tmpRoot As Xml.XmlElement
+        Dim tmpRoot As XmlElement
 
         GetR_IDList = 0
 

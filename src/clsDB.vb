@@ -1,0 +1,2 @@
+Public Class clsDB
+End Class

@@ -1,0 +1,2 @@
+Public Class clsDBLevel
+End Class

@@ -1,0 +1,2 @@
+Public Class clsDBList
+End Class

@@ -1,0 +1,2 @@
+Public Class clsDataFilter
+End Class

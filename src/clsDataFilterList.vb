@@ -1,0 +1,2 @@
+Public Class clsDataFilterList
+End Class

@@ -1,0 +1,2 @@
+Public Class clsFieldVal
+End Class

@@ -1,0 +1,2 @@
+Public Class clsFieldValList
+End Class
