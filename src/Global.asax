@@ -1,0 +1,1 @@
+<%@ Application Inherits="FacialRecognition.Global_asax" Language="C#" %>

@@ -1,0 +1,149 @@
+Imports System.IO
+Imports System.Net
+Imports System.Xml.Linq
+
+' The licence is shared by every session of the site: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>Issue 2's jobs through the running site: start, registration check, logon and the licence.</summary>
+Public Class LogonTests
+
+    ''' <summary>Opens the start page (which starts the session) and fills in the logon form.</summary>
+    Private Shared Function LogOn(ByVal Client As SiteClient, ByVal UserName As String, ByVal Password As String) As SitePage
+        Client.Get("")
+        Assert.EndsWith("/Logon.aspx", Client.Page.Url.AbsolutePath)
+        Return Client.PostBack(New Dictionary(Of String, String) From {
+            {"txtUserName", UserName},
+            {"txtPassword", Password},
+            {"txtScreenResolution", "1080,1920"},
+            {"txtEdgePresent", "OFF"},
+            {"lblHostName", "testhost"},
+            {"lblLocalUserName", UserName},
+            {"btnOK", "OK"}}, Follow:=False)
+    End Function
+
+    ''' <summary>Logon's Close: ends the session, which gives its licence back.</summary>
+    Private Shared Sub LogOff(ByVal Client As SiteClient)
+        Client.Get("Logon.aspx")
+        Client.PostBack(EventTarget:="btnClose")
+        Assert.Equal(HttpStatusCode.OK, Client.Page.Status)
+    End Sub
+
+    Private Shared Sub AssertSentToSessions(ByVal Page As SitePage)
+        Assert.True(Page.Location IsNot Nothing, "no redirect; the page says: " & Page.Text("lblError"))
+        Assert.Equal(HttpStatusCode.Found, Page.Status)
+        Assert.Equal("/Sessions.aspx", Page.Location.AbsolutePath)
+    End Sub
+
+    ''' <summary>LicenseFR in src/Web.config.</summary>
+    Private Shared Function LicenceLimit() As Integer
+        Dim oDir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While oDir IsNot Nothing AndAlso Not File.Exists(Path.Combine(oDir.FullName, "src", "Web.config"))
+            oDir = oDir.Parent
+        End While
+        Assert.NotNull(oDir)
+        Dim oConfig As XDocument = XDocument.Load(Path.Combine(oDir.FullName, "src", "Web.config"))
+        Return CInt(oConfig.Descendants("add").First(Function(x) CStr(x.Attribute("key")) = "LicenseFR").Attribute("value").Value)
+    End Function
+
+    <Fact>
+    Public Sub StartPageRedirectsToLogon()
+        Using oClient As New SiteClient()
+            Dim oPage As SitePage = oClient.Get("", Follow:=False)
+            Assert.Equal(HttpStatusCode.Found, oPage.Status)
+            Assert.Equal("/Logon.aspx", oPage.Location.AbsolutePath)
+
+            oPage = oClient.Get("Logon.aspx")
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("txtUserName", oPage.FormFields().Keys)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AdminLogsOnAndIsSentToSessions()
+        Using oClient As New SiteClient()
+            Try
+                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+            Finally
+                LogOff(oClient)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordShowsTheMessage()
+        Using oClient As New SiteClient()
+            Dim oPage As SitePage = LogOn(oClient, "ADMIN", "wrong")
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("Unable to logon. Please verify Username and Password.", oPage.Text("lblError"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnregisteredMachineIsRefused()
+        Dim sHost As String = "unknown-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using oClient As New SiteClient()
+            ' the registration page needs only a started session
+            oClient.Get("")
+            Dim oPage As SitePage = oClient.Get("RegistrationCheck.aspx")
+            Assert.Contains("Please click the Check Registration button", oPage.Text("lblError"))
+
+            Dim oFields As New Dictionary(Of String, String) From {
+                {"lblHostName", sHost}, {"lblLocalUserName", "tester"}, {"btnRegistrationCheck", "Check Registration"}}
+            oPage = oClient.PostBack(oFields, Follow:=False)
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("This machine ('" & sHost & "') is not known.", oPage.Text("lblError"))
+
+            ' the machine is now recorded, and waits for approval
+            oPage = oClient.PostBack(oFields, Follow:=False)
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("('" & sHost & "') is pending approval.", oPage.Text("lblError"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ErrorDisplayShowsTheErrorItIsHanded()
+        Using oClient As New SiteClient()
+            Dim oPage As SitePage = oClient.Get("ErrorDisplay.aspx?Error=" & Uri.EscapeDataString("No <b>records</b> found."))
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            ' shown as text, not as markup
+            Assert.Equal("No <b>records</b> found.", oPage.Text("lblError"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LogonPastTheLicenceLimitIsRefused()
+        Dim nLimit As Integer = LicenceLimit()
+        Assert.True(nLimit > 0, "LicenseFR must be a positive limit")
+        Dim oClients As New List(Of SiteClient)
+        Try
+            For i As Integer = 1 To nLimit
+                Dim oClient As New SiteClient()
+                oClients.Add(oClient)
+                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+            Next
+
+            Using oClient As New SiteClient()
+                Dim oPage As SitePage = LogOn(oClient, "ADMIN", "admin")
+                Assert.Equal(HttpStatusCode.OK, oPage.Status)
+                Assert.Contains("FR license has been exceeded. Please try again later.", oPage.Text("lblError"))
+                LogOff(oClient)
+            End Using
+        Finally
+            For Each oClient As SiteClient In oClients
+                LogOff(oClient)
+                oClient.Dispose()
+            Next
+        End Try
+
+        ' logging off gave the licences back
+        Using oClient As New SiteClient()
+            Try
+                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+            Finally
+                LogOff(oClient)
+            End Try
+        End Using
+    End Sub
+
+End Class
