@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Installs what is missing, restores and builds, recreates the database from schema and seed,
 # starts the site in the background, runs the tests in tests/ against it, and stops the site.
-# Exits non-zero on any failure.
+# Exits non-zero on any failure. Arguments go to dotnet test (e.g. --filter LogonTests);
+# PORT and DB_NAME may change the port and the database.
 set -euo pipefail
 ROOT="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 . "$ROOT/host/common.sh"
@@ -23,4 +24,4 @@ site_wait
 
 export FR_BASE_URL="http://127.0.0.1:$PORT/"
 say "running the tests against $FR_BASE_URL"
-dotnet test "$ROOT/tests" --no-build -nologo
+dotnet test "$ROOT/tests" --no-build -nologo "$@"

@@ -3,7 +3,7 @@
 
 PORT="${PORT:-8080}"
 FCGI_PORT="${FCGI_PORT:-$((PORT + 1000))}"
-DB_NAME=mugshot
+DB_NAME="${DB_NAME:-mugshot}"
 DB_ROLE=PELLETO
 DB_PASSWORD='<DB_PASSWORD>'
 SRC="$ROOT/src"
@@ -127,7 +127,8 @@ site_start() {
     sed -e "s|@SCRATCH@|$SCRATCH|g" -e "s|@PORT@|$PORT|g" -e "s|@FCGI_PORT@|$FCGI_PORT|g" \
         -e "s|@SRC@|$SRC|g" "$ROOT/host/nginx.conf.in" >"$SCRATCH/nginx.conf"
     say "serving $SRC on http://127.0.0.1:$PORT/ (FastCGI on 127.0.0.1:$FCGI_PORT, logs in $SCRATCH)"
-    (cd "$SRC" && MONO_IOMAP=all ODBCINI="$ROOT/host/odbc.ini" exec fastcgi-mono-server4 \
+    sed "s|^Database = .*|Database = $DB_NAME|" "$ROOT/host/odbc.ini" >"$SCRATCH/odbc.ini"
+    (cd "$SRC" && MONO_IOMAP=all ODBCINI="$SCRATCH/odbc.ini" exec fastcgi-mono-server4 \
         /applications=/:"$SRC"/ /socket=tcp:127.0.0.1:"$FCGI_PORT" \
         /logfile="$SCRATCH/fastcgi.log" /loglevels=Standard "$@") &
     SITE_PIDS="$!"
