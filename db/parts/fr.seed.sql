@@ -1,0 +1,1 @@
+-- The facial-recognition tables start empty: cases, probes and searches are made through the pages.
