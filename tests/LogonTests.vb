@@ -8,27 +8,6 @@ Imports System.Xml.Linq
 ''' <summary>Issue 2's jobs through the running site: start, registration check, logon and the licence.</summary>
 Public Class LogonTests
 
-    ''' <summary>Opens the start page (which starts the session) and fills in the logon form.</summary>
-    Private Shared Function LogOn(ByVal Client As SiteClient, ByVal UserName As String, ByVal Password As String) As SitePage
-        Client.Get("")
-        Assert.EndsWith("/Logon.aspx", Client.Page.Url.AbsolutePath)
-        Return Client.PostBack(New Dictionary(Of String, String) From {
-            {"txtUserName", UserName},
-            {"txtPassword", Password},
-            {"txtScreenResolution", "1080,1920"},
-            {"txtEdgePresent", "OFF"},
-            {"lblHostName", "testhost"},
-            {"lblLocalUserName", UserName},
-            {"btnOK", "OK"}}, Follow:=False)
-    End Function
-
-    ''' <summary>Logon's Close: ends the session, which gives its licence back.</summary>
-    Private Shared Sub LogOff(ByVal Client As SiteClient)
-        Client.Get("Logon.aspx")
-        Client.PostBack(EventTarget:="btnClose")
-        Assert.Equal(HttpStatusCode.OK, Client.Page.Status)
-    End Sub
-
     Private Shared Sub AssertSentToSessions(ByVal Page As SitePage)
         Assert.True(Page.Location IsNot Nothing, "no redirect; the page says: " & Page.Text("lblError"))
         Assert.Equal(HttpStatusCode.Found, Page.Status)
@@ -63,9 +42,9 @@ Public Class LogonTests
     Public Sub AdminLogsOnAndIsSentToSessions()
         Using oClient As New SiteClient()
             Try
-                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+                AssertSentToSessions(oClient.LogOn("ADMIN", "admin"))
             Finally
-                LogOff(oClient)
+                oClient.LogOff()
             End Try
         End Using
     End Sub
@@ -73,7 +52,7 @@ Public Class LogonTests
     <Fact>
     Public Sub WrongPasswordShowsTheMessage()
         Using oClient As New SiteClient()
-            Dim oPage As SitePage = LogOn(oClient, "ADMIN", "wrong")
+            Dim oPage As SitePage = oClient.LogOn("ADMIN", "wrong")
             Assert.Equal(HttpStatusCode.OK, oPage.Status)
             Assert.Contains("Unable to logon. Please verify Username and Password.", oPage.Text("lblError"))
         End Using
@@ -120,18 +99,18 @@ Public Class LogonTests
             For i As Integer = 1 To nLimit
                 Dim oClient As New SiteClient()
                 oClients.Add(oClient)
-                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+                AssertSentToSessions(oClient.LogOn("ADMIN", "admin"))
             Next
 
             Using oClient As New SiteClient()
-                Dim oPage As SitePage = LogOn(oClient, "ADMIN", "admin")
+                Dim oPage As SitePage = oClient.LogOn("ADMIN", "admin")
                 Assert.Equal(HttpStatusCode.OK, oPage.Status)
                 Assert.Contains("FR license has been exceeded. Please try again later.", oPage.Text("lblError"))
-                LogOff(oClient)
+                oClient.LogOff()
             End Using
         Finally
             For Each oClient As SiteClient In oClients
-                LogOff(oClient)
+                oClient.LogOff()
                 oClient.Dispose()
             Next
         End Try
@@ -139,9 +118,9 @@ Public Class LogonTests
         ' logging off gave the licences back
         Using oClient As New SiteClient()
             Try
-                AssertSentToSessions(LogOn(oClient, "ADMIN", "admin"))
+                AssertSentToSessions(oClient.LogOn("ADMIN", "admin"))
             Finally
-                LogOff(oClient)
+                oClient.LogOff()
             End Try
         End Using
     End Sub

@@ -73,6 +73,27 @@ Public Class SiteClient
         Loop
     End Function
 
+    ''' <summary>Opens the start page (which starts the session) and fills in the logon form.</summary>
+    Public Function LogOn(ByVal UserName As String, ByVal Password As String) As SitePage
+        Me.Get("")
+        Assert.EndsWith("/Logon.aspx", Page.Url.AbsolutePath)
+        Return PostBack(New Dictionary(Of String, String) From {
+            {"txtUserName", UserName},
+            {"txtPassword", Password},
+            {"txtScreenResolution", "1080,1920"},
+            {"txtEdgePresent", "OFF"},
+            {"lblHostName", "testhost"},
+            {"lblLocalUserName", UserName},
+            {"btnOK", "OK"}}, Follow:=False)
+    End Function
+
+    ''' <summary>Logon's Close: ends the session, which gives its licence back.</summary>
+    Public Sub LogOff()
+        Me.Get("Logon.aspx")
+        PostBack(EventTarget:="btnClose")
+        Assert.Equal(HttpStatusCode.OK, Page.Status)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_Http.Dispose()
     End Sub
