@@ -32,3 +32,346 @@
         }
     });
 })();
+
+// Lineup (Lineup.aspx with its frames Review.aspx and LineupImages.aspx), Crop, Zoom, Options.
+// The workspace keeps the selected image in its txtSelectedO_ID ("O_ID,Review|Lineup"); the
+// lineup frame's images are sent to the server in txtLineupImagesInfo, one ";" entry per slot
+// of the shown page: "offset,O_ID,candidate,selected,ManipulatedO_ID,X,Y,Width,Height,
+// Rotation,Brightness,Contrast,Mirror,InsertedO_ID" (modLineupFunctions.UpdateLineupImages).
+var LN = (function () {
+    var CROP = ["CropX", "CropY", "CropWidth", "CropHeight", "CropRotation", "CropBrightness", "CropContrast", "CropMirror"];
+    var ACTION_FLAG = { DataandImages: "DataImg", Data: "Data", Zoom: "Zoom", Other: "Other", Linked: "Linked", Similar: "Similar",
+        InsertRandom: "InsertRandom", InsertPosition: "InsertPosition", InsertCandRandom: "InsertCandRandom",
+        InsertCandSimilar: "InsertCandSimilar", Print: "Print", Crop: "Crop", Remove: "Remove", Mark: "Mark" };
+    var ACTION_BUTTON = { DataandImages: "btnDataImages", Data: "btnDataOnly", Zoom: "btnZoom", Other: "btnOtherViews",
+        Linked: "btnLinkedImages", Similar: "btnSimilarImages", InsertRandom: "btnInsertRandom", InsertPosition: "btnInsertPosition",
+        InsertCandRandom: "btnInsertCandidate", InsertCandSimilar: "btnInsertCandidateSimilar", Print: "btnPrint",
+        Crop: "btnCrop", Remove: "btnRemoveImage", Mark: "btnMarkCandidate" };
+    function top() { return window.parent && window.parent.document.getElementById("frameLineup") ? window.parent : window; }
+    function el(doc, id) { return doc && doc.getElementById(id); }
+    function val(doc, id) { var e = el(doc, id); return e ? e.value : ""; }
+    function msg(n) { return val(top().document, "ScriptMsg" + n) || "Please select an image."; }
+    function frame(name) {
+        var f = top().document.getElementById(name);
+        try { return f && (f.contentDocument || f.contentWindow.document); } catch (e) { return null; }
+    }
+    function panel(doc) { return doc.body ? doc.body.getAttribute("data-panel") : ""; }
+    function images(doc) {
+        if (!doc) return [];
+        return Array.prototype.slice.call(doc.querySelectorAll("img.dwpImage")).sort(function (a, b) {
+            return parseInt(a.id.substr(5), 10) - parseInt(b.id.substr(5), 10);
+        });
+    }
+    function id(img) { return img.getAttribute("O_ID") || img.getAttribute("InsertedO_ID") || ""; }
+    function info(doc) {
+        return images(doc).map(function (img, k) {
+            var f = [k, img.getAttribute("O_ID") || "", img.getAttribute("candidate") || "0",
+                     img.getAttribute("data-selected") === "1" ? "True" : "False", img.getAttribute("ManipulatedO_ID") || ""];
+            CROP.forEach(function (a) { f.push(img.getAttribute(a) || "0"); });
+            return f.concat([img.getAttribute("InsertedO_ID") || ""]).join(",");
+        }).join(";");
+    }
+    // the parent's copy of the lineup frame's images, for its own buttons
+    function keep() {
+        var t = top().document, doc = frame("frameLineup"), s = info(doc);
+        if (el(t, "txtLineupImagesInfo")) el(t, "txtLineupImagesInfo").value = s;
+        if (el(t, "txtLineupUpdate") && el(doc, "txtLineupUpdate")) el(t, "txtLineupUpdate").value = el(doc, "txtLineupUpdate").value;
+        return true;
+    }
+    // the lineup frame posts its images back (the page applies them and shows them again)
+    function postLineup(doc) {
+        el(doc, "txtLineupImagesInfo").value = info(doc);
+        el(doc, "txtLineupUpdate").value = "True";
+        doc.forms[0].submit();
+    }
+    function selection() {
+        var v = val(top().document, "txtSelectedO_ID").split(",");
+        if (!v[0]) return null;
+        var doc = frame(v[1] === "Lineup" ? "frameLineup" : "frameReview");
+        var img = images(doc).filter(function (i) { return i.getAttribute("data-selected") === "1"; })[0] ||
+                  images(doc).filter(function (i) { return id(i) === v[0]; })[0];
+        if (img) img.setAttribute("data-selected", "1");
+        return { id: v[0], panel: v[1], doc: doc, img: img };
+    }
+    function need(panelName) {
+        var s = selection();
+        if (!s || (panelName && s.panel !== panelName) || !s.img) { alert(msg(panelName === "Lineup" ? 3 : panelName === "Review" ? 2 : 1)); return null; }
+        return s;
+    }
+    function copy(from, to, candidate) {
+        ["O_ID", "link", "InsertedO_ID", "ManipulatedO_ID"].concat(CROP).forEach(function (a) { to.setAttribute(a, from ? (from.getAttribute(a) || "") : ""); });
+        if (!from) CROP.forEach(function (a) { to.setAttribute(a, "0"); });
+        to.setAttribute("candidate", candidate ? "1" : "0");
+        to.src = from ? from.src : "./graphics/black_blank.jpg";
+    }
+    function empty(img) { return !id(img); }
+    function candidates(doc, one) {
+        if (val(doc, "txtAllowOnlyOneCandidate") !== "1") return true;
+        images(doc).forEach(function (i) { if (i !== one) i.setAttribute("candidate", "0"); });
+        return true;
+    }
+    // puts the review image src into the lineup at slot (1-based on the page; 0 = a random empty one)
+    function insert(src, slot, candidate, post) {
+        var doc = frame("frameLineup"), imgs = images(doc), target;
+        if (!doc || !imgs.length) return false;
+        if (val(doc, "txtLineupPreventDupsVal") === "1" && imgs.some(function (i) {
+            return (i.getAttribute("O_ID") && i.getAttribute("O_ID") === src.getAttribute("O_ID")) ||
+                   (src.getAttribute("link") && i.getAttribute("link") === src.getAttribute("link"));
+        })) { alert(msg(5)); return false; }
+        if (slot > 0) target = imgs[slot - 1];
+        else {
+            var free = imgs.filter(empty);
+            if (!free.length) { alert(msg(4)); return false; }
+            target = free[Math.floor(Math.random() * free.length)];
+        }
+        if (!target) { alert(msg(8)); return false; }
+        copy(src, target, candidate);
+        if (candidate) candidates(doc, target);
+        if (post !== false) postLineup(doc);
+        return true;
+    }
+    function stop() { var e = window.event; if (e) e.preventDefault(); }
+    function action(doc, code) {
+        var p = panel(doc), flag = el(doc, "txt" + p + (ACTION_FLAG[code] || "") + "Val"), t = top().document, b;
+        if (!ACTION_BUTTON[code]) return;
+        if (flag && flag.value === "0") { alert(msg(10)); return; }
+        b = el(t, ACTION_BUTTON[code]);
+        if (b) b.click();
+    }
+    return { top: top, el: el, val: val, msg: msg, frame: frame, panel: panel, images: images, id: id, info: info, keep: keep,
+             postLineup: postLineup, selection: selection, need: need, copy: copy, insert: insert, stop: stop, action: action,
+             candidates: candidates, drag: null };
+})();
+
+// the images of both panels: select, click actions, drag and drop
+function fnHighLightImage(img) {
+    var doc = img.ownerDocument, t = LN.top().document;
+    ["frameReview", "frameLineup"].forEach(function (f) {
+        LN.images(LN.frame(f)).forEach(function (i) { i.removeAttribute("data-selected"); i.classList.remove("imgSelected"); });
+    });
+    if (!LN.id(img)) { if (LN.el(t, "txtSelectedO_ID")) LN.el(t, "txtSelectedO_ID").value = ""; return; }
+    img.setAttribute("data-selected", "1");
+    img.classList.add("imgSelected");
+    if (LN.el(t, "txtSelectedO_ID")) LN.el(t, "txtSelectedO_ID").value = LN.id(img) + "," + LN.panel(doc);
+}
+
+function CheckClick() {
+    var e = window.event, img = e && e.target;
+    if (!img || e.button !== 2) return;
+    fnHighLightImage(img);
+    if (LN.id(img)) LN.action(img.ownerDocument, LN.val(img.ownerDocument, "txtRightClickVal"));
+}
+
+function fnHandleDragStart() {
+    var e = window.event, img = e.target, doc = img.ownerDocument, p = LN.panel(doc);
+    if (!LN.id(img) || LN.val(doc, "txt" + p + "DragVal") === "0") { e.preventDefault(); return; }
+    e.dataTransfer.setData("text/plain", LN.id(img));
+    LN.top().LN.drag = { panel: p, img: img };
+}
+
+function fnHandleDragOver() {
+    var e = window.event;
+    if (LN.panel(e.target.ownerDocument) === "Lineup") e.preventDefault();
+}
+
+function fnHandleDrop() {
+    var e = window.event, target = e.target, doc = target.ownerDocument, d = LN.top().LN.drag, keep;
+    e.preventDefault();
+    LN.top().LN.drag = null;
+    if (!d || LN.panel(doc) !== "Lineup" || d.img === target) return;
+    if (d.panel === "Review") {
+        LN.insert(d.img, LN.val(doc, "txtLineupRandomDragVal") === "1" ? 0 : LN.images(doc).indexOf(target) + 1, false);
+        return;
+    }
+    keep = document.createElement("img");
+    LN.copy(target, keep, target.getAttribute("candidate") === "1");
+    LN.copy(d.img, target, d.img.getAttribute("candidate") === "1");
+    LN.copy(LN.id(keep) ? keep : null, d.img, keep.getAttribute("candidate") === "1");
+    LN.postLineup(doc);
+}
+
+window.addEventListener("load", function () {
+    if (!document.body || !LN.panel(document)) return;
+    document.addEventListener("contextmenu", function (e) { if (e.target.classList && e.target.classList.contains("dwpImage")) e.preventDefault(); });
+    document.addEventListener("dblclick", function (e) {
+        if (e.target.classList && e.target.classList.contains("dwpImage") && LN.id(e.target)) LN.action(document, LN.val(document, "txtLeftClickVal"));
+    });
+});
+
+// Review and LineupImages: full view of a panel, add all review images, the lineup frame's buttons
+function fnToggleFullView(panelName) {
+    var t = LN.top();
+    LN.stop();
+    LN.keep();
+    t.__doPostBack("FullView", panelName);
+}
+
+function fnSelectAll() {
+    var t = LN.top();
+    LN.stop();
+    LN.keep();
+    t.__doPostBack("SelectAll", "");
+}
+
+function fnUpdatePanelImages() {
+    document.getElementById("txtLineupImagesInfo").value = LN.info(document);
+    return true;
+}
+
+function fnSaveLineup() {
+    var imgs = LN.images(document);
+    if (LN.val(document, "txtLineupRequireFullVal") === "1" && imgs.some(function (i) { return !LN.id(i); })) {
+        alert("Every position of the lineup must hold an image before it is saved.");
+        return false;
+    }
+    return fnUpdatePanelImages();
+}
+
+function fnSaveAsLineup() {
+    return fnSaveLineup();
+}
+
+function fnPrintLineup() {
+    LN.keep();
+    LN.top().__doPostBack("PrintLineup", "");
+    return false;
+}
+
+function fnAddToLineup() {
+    LN.keep();
+    LN.top().__doPostBack("AddToLineup", "");
+    return false;
+}
+
+function fnConfirmDelete() {
+    return window.confirm("Are you sure you want to delete this?");
+}
+
+// Lineup.aspx: the buttons of the workspace
+function fnLineupFind() {
+    var t = document, rev = LN.frame("frameReview");
+    if (typeof RetrieveSearchData === "function" && !RetrieveSearchData()) return false;
+    if (!rev || !LN.el(rev, "txttempXMLData")) return false;
+    if (!LN.val(t, "txttempXMLData")) { alert(LN.msg(11)); return false; }
+    if (LN.el(t, "txtSearchReason") && LN.el(rev, "txtSearchReason")) LN.el(rev, "txtSearchReason").value = LN.val(t, "txtSearchReason");
+    LN.el(rev, "txttempXMLData").value = LN.val(t, "txttempXMLData");
+    LN.el(rev, "txttempImageCategory").value = LN.val(t, "lstCategories");
+    LN.el(rev, "txttempCustomSearch").value = LN.val(t, "lstCustomSearch");
+    rev.forms[0].submit();
+    return false;
+}
+
+function btnFind_onclick() {
+    if (document.getElementById("frameReview")) return fnLineupFind();
+    return typeof RetrieveSearchData === "function" ? RetrieveSearchData() : true;
+}
+
+function fnUpdateLineupImageInfo() {
+    return LN.keep();
+}
+
+function fnSelected() {
+    return LN.need() ? LN.keep() : false;
+}
+
+function fnDisplayDataImg() { return fnSelected(); }
+function fnDisplayData() { return fnSelected(); }
+function fnDisplayZoom() { return fnSelected(); }
+function fnDisplayPrint() { return fnSelected(); }
+function fnSimilarImages() { return fnSelected(); }
+function fnCropImage() { return LN.need("Lineup") ? LN.keep() : false; }
+
+function fnRetrieveImageTypes(type) {
+    var s = LN.need(), rev = LN.frame("frameReview");
+    if (!s || !rev) return false;
+    LN.keep();
+    rev.defaultView.__doPostBack("ImageSearchElement", s.id + ",," + LN.val(document, "lstCategories") + "," + type);
+    return false;
+}
+
+function fnInsertImageRandom(candidate) {
+    var s = LN.need("Review");
+    if (s) LN.insert(s.img, 0, candidate);
+    return false;
+}
+
+function fnInsertImagePosition() {
+    var s = LN.need("Review"), n;
+    if (!s) return false;
+    n = parseInt(window.prompt(LN.msg(7), "1"), 10);
+    if (n > 0) LN.insert(s.img, n, false);
+    return false;
+}
+
+// the candidate goes into the lineup and the similar images search runs on it
+function fnCandidateSimilarImages() {
+    var s = LN.need("Review");
+    if (!s || !LN.insert(s.img, 0, true, false)) return false;
+    return LN.keep();
+}
+
+function fnRemoveLineupImage() {
+    var s = LN.need("Lineup");
+    if (!s) return false;
+    LN.copy(null, s.img, false);
+    s.img.removeAttribute("data-selected");
+    LN.el(document, "txtSelectedO_ID").value = "";
+    LN.postLineup(s.doc);
+    return false;
+}
+
+function fnMarkUnmarkCandidate() {
+    var s = LN.need("Lineup"), on;
+    if (!s) return false;
+    on = s.img.getAttribute("candidate") !== "1";
+    s.img.setAttribute("candidate", on ? "1" : "0");
+    if (on) LN.candidates(s.doc, s.img);
+    LN.postLineup(s.doc);
+    return false;
+}
+
+function fnResetSearch() {
+    return window.confirm(LN.msg(6)) && LN.keep();
+}
+
+function fnSwitchDB() {
+    LN.keep();
+    __doPostBack("lstDatabases", "");
+    return false;
+}
+
+// Crop.aspx: a box dragged on the image is the crop (in the image's own pixels)
+function fnRetrieve_Crop_Values() {
+    var box = window.LNCrop;
+    document.getElementById("txtCropVal").value = box && box.w > 0 && box.h > 0 ? [box.x, box.y, box.w, box.h].join(",") : "";
+    return true;
+}
+
+window.addEventListener("load", function () {
+    var img = document.getElementById("fullimg"), mark = document.getElementById("divCropBox"), start = null;
+    if (!img || !mark || !document.getElementById("txtCropVal")) return;
+    function at(e) {
+        var r = img.getBoundingClientRect(), k = img.naturalWidth / r.width;
+        return { x: Math.max(0, Math.min(img.naturalWidth, Math.round((e.clientX - r.left) * k))),
+                 y: Math.max(0, Math.min(img.naturalHeight, Math.round((e.clientY - r.top) * k))), k: k, r: r };
+    }
+    img.addEventListener("mousedown", function (e) { e.preventDefault(); start = at(e); });
+    window.addEventListener("mousemove", function (e) {
+        if (!start) return;
+        var p = at(e), b = { x: Math.min(p.x, start.x), y: Math.min(p.y, start.y), w: Math.abs(p.x - start.x), h: Math.abs(p.y - start.y) };
+        window.LNCrop = b;
+        mark.style.cssText = "display:block;left:" + (img.offsetLeft + b.x / p.k) + "px;top:" + (img.offsetTop + b.y / p.k) + "px;width:" +
+            (b.w / p.k) + "px;height:" + (b.h / p.k) + "px";
+    });
+    window.addEventListener("mouseup", function () { start = null; });
+});
+
+// Zoom.aspx: the increment must be a number before the server grows or shrinks the image
+function fnZoomIncrement() {
+    var v = document.getElementById("txtIncrement").value;
+    if (isNaN(parseInt(v, 10))) { alert("The increment must be a number."); return false; }
+    return true;
+}
+function btnZoomIn_onclick() { return fnZoomIncrement(); }
+function btnZoomOut_onclick() { return fnZoomIncrement(); }
+function btnReset_onclick() { return true; }
