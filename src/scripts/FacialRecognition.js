@@ -32,3 +32,9 @@
         }
     });
 })();
+
+// Sessions, Session: the delete, undelete and delete-session links and buttons go ahead only
+// when the user confirms.
+function fnConfirm() {
+    return window.confirm("Are you sure?");
+}
