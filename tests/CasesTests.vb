@@ -241,6 +241,32 @@ Public Class CasesTests
     End Sub
 
     <Fact>
+    Public Sub ExpiredPasswordMustBeChanged()
+        Using oClient As New SiteClient()
+            Try
+                Dim oPage As SitePage = oClient.LogOn("EXPIRED", "expired")
+                Assert.Equal("/PasswordChange.aspx", oPage.Location.AbsolutePath)
+                oPage = oClient.Get(oPage.Location.PathAndQuery)
+                Assert.Equal("Your password has expired.", oPage.Text("lblError"))
+                Assert.DoesNotContain("txtOldPswd", oPage.FormFields().Keys)
+                oPage = oClient.PostBack(Fields("btnClose", "Close"))
+                Assert.Equal("You must change your password. It has expired.", oPage.Text("lblError"))
+                oPage = oClient.PostBack(Fields("txtNewPswd", "renewed", "txtConfirmPswd", "renewed", "btnOK", "OK"))
+                Assert.EndsWith("/Sessions.aspx", oPage.Url.AbsolutePath)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+        Using oClient As New SiteClient()
+            Try
+                LogOn(oClient, "EXPIRED", "renewed")
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MismatchedNewPasswordsAreRefused()
         Using oClient As New SiteClient()
             Try

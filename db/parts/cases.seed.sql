@@ -1,9 +1,10 @@
 -- Seed for the cases part (Sessions, Session and the probe pages): a user who may change his
--- password freely, and two cases of ADMIN with two probes each (the probe images are copies of
+-- password freely, one whose password has expired, and two cases of ADMIN with two probes each (the probe images are copies of
 -- seeded front faces). Applied after the schema parts.
 
 INSERT INTO users ("U_ID", "UserName", "Password", "FirstName", "LastName", "DT_PasswordExpires") VALUES
-    ('00000000-0000-0000-0001-000000000040', 'CASEWORKER', 'caseworker', 'Case', 'Worker', '2099-12-31');
+    ('00000000-0000-0000-0001-000000000040', 'CASEWORKER', 'caseworker', 'Case', 'Worker', '2099-12-31'),
+    ('00000000-0000-0000-0001-000000000041', 'EXPIRED', 'expired', 'Expired', 'Password', '2020-01-01');
 
 -- VIEWER sees only his own cases and those shared with him
 INSERT INTO denied_actions ("U_ID", "D_ID", "Code") VALUES
