@@ -191,9 +191,9 @@
                 <asp:TableCell ID="cellLineup15" runat="server" />
             </asp:TableRow>
             <asp:TableRow ID="rowStatus" runat="server" CssClass="rowStatus">
-                <asp:TableCell ID="cellPrev" runat="server" HorizontalAlign="Left"><asp:ImageButton ID="btnFirst" runat="server" ImageUrl="graphics/first.png" AlternateText="First" ToolTip="First" /><asp:ImageButton ID="btnPrev" runat="server" ImageUrl="graphics/prev.png" AlternateText="Previous" ToolTip="Previous" /></asp:TableCell>
+                <asp:TableCell ID="cellPrev" runat="server" HorizontalAlign="Left"><asp:ImageButton ID="btnFirst" runat="server" ImageUrl="graphics/first.svg" AlternateText="First" ToolTip="First" /><asp:ImageButton ID="btnPrev" runat="server" ImageUrl="graphics/prev.svg" AlternateText="Previous" ToolTip="Previous" /></asp:TableCell>
                 <asp:TableCell ID="cellStatus" runat="server" HorizontalAlign="Center" />
-                <asp:TableCell ID="cellNext" runat="server" HorizontalAlign="Right"><asp:ImageButton ID="btnNext" runat="server" ImageUrl="graphics/next.png" AlternateText="Next" ToolTip="Next" /><asp:ImageButton ID="btnLast" runat="server" ImageUrl="graphics/last.png" AlternateText="Last" ToolTip="Last" /></asp:TableCell>
+                <asp:TableCell ID="cellNext" runat="server" HorizontalAlign="Right"><asp:ImageButton ID="btnNext" runat="server" ImageUrl="graphics/next.svg" AlternateText="Next" ToolTip="Next" /><asp:ImageButton ID="btnLast" runat="server" ImageUrl="graphics/last.svg" AlternateText="Last" ToolTip="Last" /></asp:TableCell>
             </asp:TableRow>
         </asp:Table>
     </form>
