@@ -65,7 +65,9 @@ Public Class Global_asax
 
     Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when an error occurs
-
+        ' Under Mono, an error handler that rethrows while Response.Redirect ends the request
+        ' would replace the redirect with an error page; the redirect stands, as under IIS.
+        If Response.IsRequestBeingRedirected Then Server.ClearError()
     End Sub
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)

@@ -97,7 +97,7 @@ Public Class PasswordChange
 
         ' Clearing the flag lets Close and the other pages proceed normally.
         Session("PasswordExpired") = "FALSE"
-        Response.Redirect("Sessions.aspx", False)
+        Response.Redirect("Sessions.aspx", True)
         Exit Sub
 SubError:
         Throw New Exception("Error changing user password:  " & Err.Number & " " & Err.Description)

@@ -80,7 +80,7 @@ Public Class Searching
             Me.mtaRefresh.Text = "<META http-equiv=""Refresh"" content=""5;url=Searching.aspx?SS_ID=" & Server.HtmlEncode(Server.UrlEncode(Me.txtSS_ID.Value)) & """>"
         Else
             'done searching
-            Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, False)
+            Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, True)
         End If
 
         Exit Sub
