@@ -120,7 +120,7 @@ ErrorHandler:
         'auto pose correction: If set, enable auto pose correction functions; otherwise (not set), the feature is disabled. If set, the two parameters must be set to valid Server and Client ids.
         Session("AutoPoseCorrectionEnable") = System.Configuration.ConfigurationManager.AppSettings("AutoPoseCorrectionEnable")
         Session("AutoPoseCorrectionServerId") = System.Configuration.ConfigurationManager.AppSettings("AutoPoseCorrectionServerId")
-        Session("AutoPoseCorrectionClientId") = System.Configuration.ConfigurationManager.AppSettings("AutoPoseCorrectionClientId")
+        Session("AutoPoseCorrectionClient") = System.Configuration.ConfigurationManager.AppSettings("AutoPoseCorrectionClientId")
         ' Defaulted first so the session always holds a Boolean; only "true" in any letter case
         ' turns it on.
         Session("HTTP_AUTHORIZATIONLogon") = False

@@ -32,3 +32,184 @@
         }
     });
 })();
+
+// Probe pages: ProbeAddMulti (the multi-file uploader), ProbeEdit (the image editor), VideoFrame
+// (the video capture control) and Enhancements (the desktop enhancement tool that reads the .dwfr
+// request). Each posts the same hidden fields, or calls the same ProbeInsert.asmx methods, as the
+// old control did. Images travel as hex text (two uppercase digits a byte) in hidden fields and as
+// base64 in SOAP.
+var FRProbe = (function () {
+    function el(id) { return document.getElementById(id); }
+    function toHex(b) { var s = [], i; for (i = 0; i < b.length; i++) s.push((b[i] < 16 ? "0" : "") + b[i].toString(16)); return s.join("").toUpperCase(); }
+    function fromHex(h) { var b = new Uint8Array(h.length / 2), i; for (i = 0; i < b.length; i++) b[i] = parseInt(h.substr(i * 2, 2), 16); return b; }
+    function toBase64(b) { var s = "", i; for (i = 0; i < b.length; i += 0x8000) s += String.fromCharCode.apply(null, b.subarray(i, i + 0x8000)); return btoa(s); }
+    function esc(s) { return String(s).replace(/&/g, "&amp;").replace(/</g, "&lt;").replace(/>/g, "&gt;"); }
+    function jpeg(canvas) {
+        return new Promise(function (ok) { canvas.toBlob(function (blob) { blob.arrayBuffer().then(function (a) { ok(new Uint8Array(a)); }); }, "image/jpeg", 0.92); });
+    }
+    // a 24-bit BMP of the canvas
+    function bmp(canvas) {
+        var w = canvas.width, h = canvas.height, row = (w * 3 + 3) & ~3, size = 54 + row * h, b = new Uint8Array(size), v = new DataView(b.buffer);
+        var px = canvas.getContext("2d").getImageData(0, 0, w, h).data, x, y, p, q;
+        b[0] = 66; b[1] = 77; v.setUint32(2, size, true); v.setUint32(10, 54, true); v.setUint32(14, 40, true); v.setInt32(18, w, true);
+        v.setInt32(22, h, true); v.setUint16(26, 1, true); v.setUint16(28, 24, true); v.setUint32(34, row * h, true);
+        for (y = 0; y < h; y++) for (x = 0; x < w; x++) { p = ((h - 1 - y) * w + x) * 4; q = 54 + y * row + x * 3; b[q] = px[p + 2]; b[q + 1] = px[p + 1]; b[q + 2] = px[p]; }
+        return b;
+    }
+    // an image file or blob on a canvas of its own size
+    function load(blob) {
+        return createImageBitmap(blob).then(function (img) {
+            var c = document.createElement("canvas"); c.width = img.width; c.height = img.height; c.getContext("2d").drawImage(img, 0, 0); return c;
+        });
+    }
+    // one SOAP 1.1 call to ProbeInsert.asmx (on this site, whatever host the URL names); resolves
+    // with the answer's values by name (the result and the ByRef parameters)
+    function soap(url, method, args) {
+        var body = args.map(function (a) { return "<" + a[0] + ">" + esc(a[1]) + "</" + a[0] + ">"; }).join("");
+        return fetch(new URL(url, location.href).pathname, {
+            method: "POST", headers: { "Content-Type": "text/xml; charset=utf-8", "SOAPAction": '"http://calnenex.com/' + method + '"' },
+            body: '<?xml version="1.0" encoding="utf-8"?><soap:Envelope xmlns:soap="http://schemas.xmlsoap.org/soap/envelope/"><soap:Body><' +
+                method + ' xmlns="http://calnenex.com/">' + body + "</" + method + "></soap:Body></soap:Envelope>"
+        }).then(function (r) { return r.text(); }).then(function (text) {
+            var doc = new DOMParser().parseFromString(text, "text/xml"), out = {}, n;
+            var res = doc.getElementsByTagNameNS("http://calnenex.com/", method + "Response")[0];
+            if (!res) { n = doc.getElementsByTagName("faultstring")[0]; throw new Error(n ? n.textContent : "The web service did not answer."); }
+            for (n = res.firstElementChild; n; n = n.nextElementSibling) out[n.localName] = n.textContent;
+            return out;
+        });
+    }
+    function submit(field, value) { el(field).value = value; document.forms[0].submit(); }
+    return { el: el, toHex: toHex, fromHex: fromHex, toBase64: toBase64, jpeg: jpeg, bmp: bmp, load: load, soap: soap, submit: submit };
+})();
+
+// ProbeAddMulti: each chosen file goes to AddProbe as JPEG; when all are in, the page posts back.
+function fnUploadProbes() {
+    var P = FRProbe, files = P.el("fileProbes").files, status = P.el("spnUploadStatus"), i = 0;
+    if (!files.length) { status.textContent = "Choose one or more image files."; return; }
+    P.el("btnUpload").disabled = true;
+    (function next() {
+        if (i >= files.length) { P.submit("txtOKCancel", "OK"); return; }
+        var file = files[i++];
+        status.textContent = "Adding " + file.name + " (" + i + " of " + files.length + ") ...";
+        P.load(file).then(P.jpeg).then(function (bytes) {
+            return P.soap(P.el("lblURL").value, "AddProbe", [["Site", P.el("txtSite").value], ["UserName", P.el("txtUserName").value],
+                ["SSID", P.el("txtSS_ID").value], ["Probe", P.toBase64(bytes)]]);
+        }).then(function (r) {
+            if (r.AddProbeResult !== "OK") throw new Error(r.AddProbeResult);
+            next();
+        }).catch(function (e) { status.textContent = file.name + ": " + e.message; P.el("btnUpload").disabled = false; });
+    })();
+}
+
+// ProbeEdit: rotate, mirror, crop (drag a box), brightness/contrast, eye positions (a button, then
+// a click on the eye); Save posts the JPEG (and the BMP where BMP copies are kept) with the eyes.
+var fnImageEdit = (function () {
+    var P = FRProbe, work = null, sel = null, eyes = {}, eyeMode = null, drag = null;
+    function show() {
+        var c = P.el("cnvImageEdit"), g = c.getContext("2d");
+        c.width = work.width; c.height = work.height; g.drawImage(work, 0, 0);
+        g.strokeStyle = "#f00"; g.lineWidth = Math.max(1, Math.round(work.width / 200));
+        if (sel) g.strokeRect(sel.x, sel.y, sel.w, sel.h);
+        ["Left", "Right"].forEach(function (k) { if (eyes[k]) { g.beginPath(); g.arc(eyes[k].x, eyes[k].y, g.lineWidth * 4, 0, 7); g.stroke(); } });
+    }
+    function set(canvas) { work = canvas; sel = null; eyes = {}; show(); }
+    function redraw(w, h, paint) { var c = document.createElement("canvas"); c.width = w; c.height = h; paint(c.getContext("2d")); set(c); }
+    function point(e) {
+        var c = P.el("cnvImageEdit"), r = c.getBoundingClientRect();
+        return { x: Math.round((e.clientX - r.left) * c.width / r.width), y: Math.round((e.clientY - r.top) * c.height / r.height) };
+    }
+    function open(field) { return P.load(new Blob([P.fromHex(P.el(field).value)])).then(set); }
+    window.addEventListener("load", function () {
+        var c = P.el("cnvImageEdit");
+        if (!c || !P.el("txtImageData").value) return;
+        open("txtImageData");
+        c.addEventListener("mousedown", function (e) { var p = point(e); if (eyeMode) { eyes[eyeMode] = p; eyeMode = null; show(); } else { drag = p; } });
+        c.addEventListener("mousemove", function (e) {
+            if (!drag) return;
+            var p = point(e);
+            sel = { x: Math.min(p.x, drag.x), y: Math.min(p.y, drag.y), w: Math.abs(p.x - drag.x), h: Math.abs(p.y - drag.y) }; show();
+        });
+        window.addEventListener("mouseup", function () { drag = null; });
+    });
+    return function (action, arg) {
+        if (!work) return;
+        var src = work, w = src.width, h = src.height, s = sel;
+        if (action === "rotate") redraw(h, w, function (g) { g.translate(h / 2, w / 2); g.rotate(arg * Math.PI / 180); g.drawImage(src, -w / 2, -h / 2); });
+        else if (action === "mirror") redraw(w, h, function (g) { g.translate(w, 0); g.scale(-1, 1); g.drawImage(src, 0, 0); });
+        else if (action === "crop" && s && s.w > 1 && s.h > 1) redraw(s.w, s.h, function (g) { g.drawImage(src, -s.x, -s.y); });
+        else if (action === "filter") redraw(w, h, function (g) {
+            g.filter = "brightness(" + (100 + +P.el("rngBrightness").value) + "%) contrast(" + (100 + +P.el("rngContrast").value) + "%)"; g.drawImage(src, 0, 0);
+        });
+        else if (action === "eye") eyeMode = arg;
+        else if (action === "original") open("txtOriginalImageData");
+        else if (action === "save") P.jpeg(work).then(function (bytes) {
+            P.el("txtImageData").value = P.toHex(bytes);
+            if (P.el("txtBMPEnabled").value === "TRUE" && P.el("txtBMPImageData").value) {
+                var b = P.bmp(work);
+                P.el("txtBMPImageData").value = b.length <= (+P.el("txtBMPMaxSize").value || 100000) ? P.toHex(b) : "";
+            }
+            ["Left", "Right"].forEach(function (k) { P.el("txt" + k + "EyeX").value = eyes[k] ? eyes[k].x : 0; P.el("txt" + k + "EyeY").value = eyes[k] ? eyes[k].y : 0; });
+            P.submit("txtImgManipulateOKCancel", "OK");
+        });
+    };
+})();
+
+// VideoFrame: the camera shows in the page; Take Frame posts the frame as JPEG hex (lblResult OK),
+// a camera that cannot be had posts lblResult NOT OK with the reason. Capture tries again.
+var fnCaptureRetry = (function () {
+    var P = FRProbe;
+    function start() {
+        if (!navigator.mediaDevices || !navigator.mediaDevices.getUserMedia) { P.el("lblErrorMsg").value = "This browser gives no access to a camera."; P.submit("lblResult", "NOT OK"); return; }
+        navigator.mediaDevices.getUserMedia({ video: true }).then(function (stream) {
+            var video = P.el("vidCapture");
+            video.srcObject = stream; P.el("divCapture").className = "";
+            P.el("btnTakeFrame").onclick = function () {
+                var c = document.createElement("canvas");
+                c.width = video.videoWidth; c.height = video.videoHeight; c.getContext("2d").drawImage(video, 0, 0);
+                stream.getTracks().forEach(function (t) { t.stop(); });
+                P.jpeg(c).then(function (bytes) { P.el("lblVideoFrame").value = P.toHex(bytes); P.submit("lblResult", "OK"); });
+            };
+        }, function (e) { P.el("lblErrorMsg").value = e.message || String(e); P.submit("lblResult", "NOT OK"); });
+    }
+    window.addEventListener("load", function () {
+        var s = P.el("lblSubmitting");
+        if (P.el("vidCapture") && s && s.value === "SUBMITTING" && !P.el("lblResult").value) start();
+    });
+    return function () { if (window.event) window.event.preventDefault(); start(); };
+})();
+
+// Enhancements: the desktop tool's stand-in reads the .dwfr request (kept for the page's reloads);
+// Done sends the chosen image as a probe (probe and video requests), then SessionFinished.
+window.addEventListener("load", function () {
+    var P = FRProbe, url = P.el("txtURL"), tool = P.el("divEdgeTool");
+    if (!url || !tool) return;
+    var request = url.value ? fetch(url.value).then(function (r) { return r.text(); }).then(function (t) { sessionStorage.setItem("FREdgeRequest", t); return t; })
+                            : Promise.resolve(sessionStorage.getItem("FREdgeRequest"));
+    request.then(function (text) {
+        if (!text) return;
+        var r = {}, status = P.el("spnEdgeStatus");
+        text.split(/\r?\n/).forEach(function (l) { var i = l.indexOf(": "); if (i > 0) r[l.substr(0, i)] = l.substr(i + 2); });
+        var sendsImage = r.Action === "Probe" || r.Action === "VideoGrabFrame", replace = r.Action === "Probe" && r.Mode !== "ADD";
+        var who = [["Site", r.Site], ["UserName", r.UserName]];
+        P.el("divEdgeRequest").textContent = "Request: " + r.Action + (r.Mode ? " (" + r.Mode + ")" : "");
+        P.el("fileEdgeImage").parentNode.className = sendsImage ? "" : "hidden";
+        tool.className = "edgeTool";
+        P.el("btnEdgeDone").onclick = function () {
+            var file = P.el("fileEdgeImage").files[0], send = Promise.resolve();
+            if (sendsImage && file) send = P.load(file).then(P.jpeg).then(function (b) {
+                return P.soap(r.URL, "SaveImage", who.concat([["ImageType", "JPG"], ["Image", P.toBase64(b)], ["OID", ""]]));
+            }).then(function (a) {
+                if (a.SaveImageResult !== "OK") throw new Error(a.SaveImageResult);
+                return P.soap(r.URL, "AddProbeById", who.concat([["Mode", replace ? "REPLACE" : "ADD"], ["SSID", r.SS_ID], ["FPID", replace ? r.FP_ID : ""],
+                    ["OID", a.OID], ["BMPOID", ""], ["LeftEyeX", 0], ["LeftEyeY", 0], ["RightEyeX", 0], ["RightEyeY", 0]]));
+            }).then(function (a) { if (a.AddProbeByIdResult !== "OK") throw new Error(a.AddProbeByIdResult); });
+            send.then(function () { return P.soap(r.URL, "SessionFinished", who.concat([["SSID", r.SS_ID], ["SessionId", r.SessionID]])); })
+                .then(function (a) {
+                    if (a.SessionFinishedResult !== "OK") throw new Error(a.SessionFinishedResult);
+                    sessionStorage.removeItem("FREdgeRequest");
+                    status.textContent = "Finished.";
+                    location.href = "Enhancements.aspx?SS_ID=" + encodeURIComponent(P.el("txtSS_ID").value);
+                }).catch(function (e) { status.textContent = e.message; });
+        };
+    });
+});

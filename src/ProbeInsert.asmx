@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" CodeBehind="ProbeInsert.asmx.vb" Class="FacialRecognition.ProbeInsert" %>

@@ -1,0 +1,34 @@
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Waiting.aspx.vb" Inherits="FacialRecognition.Waiting" %>
+<!DOCTYPE html>
+<html>
+<head>
+    <title>Pose Correction</title>
+    <meta http-equiv="Content-Type" content="text/html; charset=utf-8" />
+    <asp:Literal ID="mtaRefresh" runat="server" />
+    <link rel="stylesheet" type="text/css" href="styles/FacialRecognition.css" />
+    <asp:Literal ID="StyleSheet" runat="server" />
+</head>
+<body id="theBody" runat="server" class="bodyLogon">
+    <form id="frmWaiting" runat="server">
+        <input type="hidden" id="txtSS_ID" runat="server" />
+        <input type="hidden" id="txtMessageId" runat="server" />
+        <table id="tblControl" runat="server" class="tblControl">
+            <tr>
+                <td class="title">Pose Correction</td>
+            </tr>
+            <tr>
+                <td><asp:Label ID="lblMessage" runat="server" /></td>
+            </tr>
+            <tr>
+                <td><asp:Label ID="lblError" runat="server" CssClass="lblError" /></td>
+            </tr>
+            <tr>
+                <td>
+                    <asp:Button ID="btnCtlReturn" runat="server" Text="Return" CssClass="button" />
+                    <asp:Button ID="btnClose" runat="server" Text="Close" CssClass="button" />
+                </td>
+            </tr>
+        </table>
+    </form>
+</body>
+</html>
