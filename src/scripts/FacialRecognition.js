@@ -213,3 +213,8 @@ window.addEventListener("load", function () {
         };
     });
 });
+// Sessions, Session: the delete, undelete and delete-session links and buttons go ahead only
+// when the user confirms.
+function fnConfirm() {
+    return window.confirm("Are you sure?");
+}
