@@ -7,6 +7,7 @@ Imports System.Net.Http
 Imports System.Net.Http.Headers
 Imports System.Reflection
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
 ''' <summary>
@@ -70,6 +71,19 @@ Public Class ProbesTests
                           "ORDER BY p.""Position"" DESC LIMIT 1", SS_ID), Byte())
     End Function
 
+    ''' <summary>The probes the case page (Session.aspx) shows, by FP_ID (upper case, no braces).</summary>
+    Private Shared Function ShownProbes(ByVal Page As SitePage) As List(Of String)
+        Assert.Equal("/Session.aspx", Page.Url.AbsolutePath)
+        Return Regex.Matches(Page.Html, "Comment\.aspx\?FP_ID=([0-9A-F-]+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+    End Function
+
+    ''' <summary>The address of the case page's link that starts with Start (for the probe FP_ID).</summary>
+    Private Shared Function CaseLink(ByVal Page As SitePage, ByVal Start As String, ByVal FP_ID As String, Optional ByVal Tail As String = "") As String
+        Dim m As Match = Regex.Match(Page.Html, "href=""(" & Regex.Escape(Start) & "[^""]*FP_ID=" & FP_ID.ToUpperInvariant() & "[^""]*" & Regex.Escape(Tail).Replace("&", "(?:&|&amp;)") & ")""")
+        Assert.True(m.Success, "the case page has no link " & Start & " for " & FP_ID)
+        Return WebUtility.HtmlDecode(m.Groups(1).Value)
+    End Function
+
     Private Shared Function ImageSize(ByVal Data() As Byte) As Size
         Using oStream As New MemoryStream(Data), oImage As Image = Image.FromStream(oStream)
             Return oImage.Size
@@ -81,7 +95,7 @@ Public Class ProbesTests
     End Function
 
     ''' <summary>Logs on as ADMIN (with the desktop tool present or not) and opens the case.</summary>
-    Private Shared Sub OpenCase(ByVal Client As SiteClient, ByVal SS_ID As String, Optional ByVal EdgePresent As Boolean = False)
+    Private Shared Function OpenCase(ByVal Client As SiteClient, ByVal SS_ID As String, Optional ByVal EdgePresent As Boolean = False) As SitePage
         If EdgePresent Then
             Client.Get("")
             Client.PostBack(New Dictionary(Of String, String) From {
@@ -91,8 +105,9 @@ Public Class ProbesTests
             Client.LogOn("ADMIN", "admin")
         End If
         Dim oPage As SitePage = Client.Get("SessionDisplay.aspx?SS_ID=" & SS_ID)
-        Assert.Contains(oPage.Redirects, Function(u) u.AbsolutePath = "/Session.aspx")
-    End Sub
+        Assert.Equal("/Session.aspx", oPage.Url.AbsolutePath)
+        Return oPage
+    End Function
 
     ''' <summary>
     ''' Posts the last page's form with a file in txtFilename and the named button, as a browser's
@@ -150,15 +165,17 @@ Public Class ProbesTests
         Using oClient As New SiteClient()
             Try
                 OpenCase(oClient, sSS_ID)
-                oClient.Get("Probe.aspx")
+                ' the case's Add Probe button
+                Assert.Equal("/Probe.aspx", oClient.PostBack(New Dictionary(Of String, String) From {{"btnAdd", "Add Probe"}}).Url.AbsolutePath)
                 Dim oPage As SitePage = PostFile(oClient, Face(1), "image/jpeg", "btnOk")
                 Assert.True(oPage.Location IsNot Nothing, "no redirect; the page says: " & oPage.Text("lblError"))
                 Assert.Equal("/SessionDisplay.aspx", oPage.Location.AbsolutePath)
 
-                Assert.Equal(1, ProbeCount(sSS_ID))
-                Dim sO_ID As String = Cell("SELECT upper(CAST(""O_ID"" AS text)) FROM fr_probes WHERE ""SS_ID"" = CAST(? AS uuid)", sSS_ID).ToString()
+                Dim sFP_ID As String = Cell("SELECT upper(CAST(""FP_ID"" AS text)) FROM fr_probes WHERE ""SS_ID"" = CAST(? AS uuid)", sSS_ID).ToString()
+                Assert.Equal(New String() {sFP_ID}, ShownProbes(oClient.Get(oPage.Location.PathAndQuery)).ToArray())
                 Assert.Equal(ImageSize(Face(1)), ImageSize(NewestProbeImage(sSS_ID)))
                 ' the probe's image file is in images/
+                Dim sO_ID As String = Cell("SELECT upper(CAST(""O_ID"" AS text)) FROM fr_probes WHERE ""SS_ID"" = CAST(? AS uuid)", sSS_ID).ToString()
                 Assert.Equal(HttpStatusCode.OK, oClient.Get("images/%7B" & sO_ID & "%7D.0.jpg").Status)
             Finally
                 oClient.LogOff()
@@ -194,6 +211,7 @@ Public Class ProbesTests
                 oClient.LogOn("ADMIN", "admin")
                 Dim oPage As SitePage = oClient.Get("ProbeAdd.aspx?R_ID=" & sR_ID & "&D_ID=" & sD_ID & "&O_ID=" & sO_ID & "&SS_ID=" & sSS_ID)
                 Assert.Equal("/SessionDisplay.aspx", oPage.Redirects(0).AbsolutePath)
+                Assert.Equal(1, ShownProbes(oPage).Count)
                 ' a copy of the gallery image
                 Assert.Equal(CType(Cell("SELECT ""Data"" FROM objects WHERE ""O_ID"" = CAST(? AS uuid)", sO_ID), Byte()), NewestProbeImage(sSS_ID))
             Finally
@@ -217,7 +235,7 @@ Public Class ProbesTests
                 Next
                 Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {{"txtOKCancel", "OK"}})
                 Assert.Equal("/SessionDisplay.aspx", oPage.Redirects(0).AbsolutePath)
-                Assert.Equal(2, ProbeCount(sSS_ID))
+                Assert.Equal(2, ShownProbes(oPage).Count)
             Finally
                 oClient.LogOff()
             End Try
@@ -229,10 +247,9 @@ Public Class ProbesTests
         Dim sSS_ID As String = NewCase()
         Assert.Equal("OK", Soap("AddProbe", {"Site", "MAIN", "UserName", "ADMIN", "SSID", sSS_ID, "Probe", Convert.ToBase64String(Face(4))})("AddProbeResult"))
         Dim sFP_ID As String = Cell("SELECT CAST(""FP_ID"" AS text) FROM fr_probes WHERE ""SS_ID"" = CAST(? AS uuid)", sSS_ID).ToString()
-        Dim sEdit As String = "ProbeEdit.aspx?SS_ID=" & sSS_ID & "&FP_ID=" & sFP_ID & "&Mode=REPLACE"
         Using oClient As New SiteClient()
             Try
-                OpenCase(oClient, sSS_ID)
+                Dim sEdit As String = CaseLink(OpenCase(oClient, sSS_ID), "ProbeEdit.aspx", sFP_ID, "&Mode=REPLACE")
                 Dim oFields As Dictionary(Of String, String) = oClient.Get(sEdit).FormFields()
                 Dim oSize As Size = ImageSize(Face(4))
                 Assert.Equal(oSize, ImageSize(HexBytes(oFields("txtImageData"))))
@@ -248,6 +265,7 @@ Public Class ProbesTests
                     {"txtImageData", ToHex(abRotated)}, {"txtImgManipulateOKCancel", "OK"},
                     {"txtLeftEyeX", "80"}, {"txtLeftEyeY", "60"}, {"txtRightEyeX", "120"}, {"txtRightEyeY", "61"}})
                 Assert.Equal("/SessionDisplay.aspx", oPage.Redirects(0).AbsolutePath)
+                Assert.Equal(New String() {sFP_ID.ToUpperInvariant()}, ShownProbes(oPage).ToArray())
 
                 ' the page now shows the rotated image; the original stays
                 oFields = oClient.Get(sEdit).FormFields()
@@ -280,6 +298,7 @@ Public Class ProbesTests
                 ' the capture control posts the frame
                 oPage = oClient.PostBack(New Dictionary(Of String, String) From {{"lblVideoFrame", ToHex(Face(5))}, {"lblResult", "OK"}})
                 Assert.Equal("/SessionDisplay.aspx", oPage.Redirects(0).AbsolutePath)
+                Assert.Equal(1, ShownProbes(oPage).Count)
                 Assert.Equal(Face(5), NewestProbeImage(sSS_ID))
             Finally
                 oClient.LogOff()
@@ -376,12 +395,12 @@ Public Class ProbesTests
         Dim sFP_ID As String = Cell("SELECT CAST(""FP_ID"" AS text) FROM fr_probes WHERE ""SS_ID"" = CAST(? AS uuid)", sSS_ID).ToString()
         Using oClient As New SiteClient()
             Try
-                oClient.LogOn("ADMIN", "admin")
-                Dim oPage As SitePage = oClient.Get("AutoPose.aspx?SS_ID=" & sSS_ID & "&FP_ID=" & sFP_ID & "&Angle=R45")
+                Dim sPose As String = CaseLink(OpenCase(oClient, sSS_ID), "AutoPose.aspx", sFP_ID, "&Angle=R45")
+                Dim oPage As SitePage = oClient.Get(sPose)
                 Assert.Equal("/Waiting.aspx", oPage.Redirects(0).AbsolutePath)
                 Assert.Equal("/SessionDisplay.aspx", oPage.Redirects(1).AbsolutePath)
                 ' the corrected face is a new probe; the answered request is gone
-                Assert.Equal(2, ProbeCount(sSS_ID))
+                Assert.Equal(2, ShownProbes(oPage).Count)
                 Assert.Equal(0, CInt(Cell("SELECT count(*) FROM fr_requests WHERE ""Message"" LIKE ?", "%" & sFP_ID & "%")))
             Finally
                 oClient.LogOff()
