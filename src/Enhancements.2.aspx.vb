@@ -122,7 +122,7 @@ Partial Public Class Enhancements
 
             Else
                 ' we're done enhancing, transition to the display page
-                Response.Redirect("SessionDisplay.aspx?SS_ID=" & txtSS_ID.Value, False)
+                Response.Redirect("SessionDisplay.aspx?SS_ID=" & txtSS_ID.Value, True)
 
 
             End If

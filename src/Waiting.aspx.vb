@@ -77,7 +77,7 @@ Public Class Waiting
         End If
 
         ' Otherwise we are finished with the AutoPose command. Go to session page.
-        Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, False)
+        Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, True)
         Exit Sub
 
 LocalError:
@@ -152,7 +152,7 @@ LocalError:
             ProcessMessage = 0
 
             ' Show results.
-            Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, False)
+            Response.Redirect("SessionDisplay.aspx?SS_ID=" & Me.txtSS_ID.Value, True)
             Exit Function
         End If
         ProcessMessage = 0
