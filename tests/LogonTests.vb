@@ -16,12 +16,7 @@ Public Class LogonTests
 
     ''' <summary>LicenseFR in src/Web.config.</summary>
     Private Shared Function LicenceLimit() As Integer
-        Dim oDir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While oDir IsNot Nothing AndAlso Not File.Exists(Path.Combine(oDir.FullName, "src", "Web.config"))
-            oDir = oDir.Parent
-        End While
-        Assert.NotNull(oDir)
-        Dim oConfig As XDocument = XDocument.Load(Path.Combine(oDir.FullName, "src", "Web.config"))
+        Dim oConfig As XDocument = XDocument.Load(Path.Combine(Root(), "src", "Web.config"))
         Return CInt(oConfig.Descendants("add").First(Function(x) CStr(x.Attribute("key")) = "LicenseFR").Attribute("value").Value)
     End Function
 

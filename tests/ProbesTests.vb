@@ -5,7 +5,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Http
 Imports System.Net.Http.Headers
-Imports System.Reflection
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
@@ -23,36 +22,8 @@ Public Class ProbesTests
 
     ' ---------------------------------------------------------------- helpers
 
-    ''' <summary>The repository's root (the folder holding src/Web.config).</summary>
-    Private Shared Function Root() As String
-        Dim oDir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While oDir IsNot Nothing AndAlso Not File.Exists(Path.Combine(oDir.FullName, "src", "Web.config"))
-            oDir = oDir.Parent
-        End While
-        Return oDir.FullName
-    End Function
-
     Private Shared Function Face(ByVal N As Integer) As Byte()
         Return File.ReadAllBytes(Path.Combine(Root(), "db", "images", "face" & N & ".jpg"))
-    End Function
-
-    ''' <summary>The site's database (DB_NAME, as the test script names it).</summary>
-    Private Shared Function Db() As OdbcConnection
-        Dim oConn As New OdbcConnection("Driver={PostgreSQL Unicode};Server=localhost;Port=5432;Database=" &
-                                        If(Environment.GetEnvironmentVariable("DB_NAME"), "mugshot") & ";Uid=PELLETO;Pwd=<DB_PASSWORD>")
-        oConn.Open()
-        Return oConn
-    End Function
-
-    ''' <summary>The first cell of a query (Nothing when there is no row).</summary>
-    Private Shared Function Cell(ByVal Sql As String, ByVal ParamArray Args() As Object) As Object
-        Using oConn As OdbcConnection = Db(), oCmd As New OdbcCommand(Sql, oConn)
-            For Each oArg As Object In Args
-                oCmd.Parameters.AddWithValue("", oArg)
-            Next
-            Dim oValue As Object = oCmd.ExecuteScalar()
-            Return If(IsDBNull(oValue), Nothing, oValue)
-        End Using
     End Function
 
     ''' <summary>A new case of ADMIN (the row Sessions.aspx's New would make); its SS_ID.</summary>
@@ -110,29 +81,6 @@ Public Class ProbesTests
     End Function
 
     ''' <summary>
-    ''' Posts the last page's form with a file in txtFilename and the named button, as a browser's
-    ''' multipart post (SiteClient posts url-encoded forms only: its HttpClient, with the session
-    ''' cookie, is borrowed). Returns the answer unfollowed.
-    ''' </summary>
-    Private Shared Function PostFile(ByVal Client As SiteClient, ByVal Data() As Byte, ByVal ContentType As String, ByVal Button As String) As SitePage
-        Dim oHttp As HttpClient = CType(GetType(SiteClient).GetField("m_Http", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Client), HttpClient)
-        Using oForm As New MultipartFormDataContent()
-            For Each kv In Client.Page.FormFields()
-                oForm.Add(New StringContent(kv.Value), kv.Key)
-            Next
-            oForm.Add(New StringContent(Button), Button)
-            Dim oFile As New ByteArrayContent(Data)
-            oFile.Headers.ContentType = New MediaTypeHeaderValue(ContentType)
-            oForm.Add(oFile, "txtFilename", "probe.jpg")
-            Dim oUrl As Uri = Client.Page.FormAction()
-            Using oResponse As HttpResponseMessage = oHttp.PostAsync(oUrl, oForm).Result
-                Return New SitePage With {.Status = oResponse.StatusCode, .Url = oUrl, .Html = oResponse.Content.ReadAsStringAsync().Result,
-                    .Location = If(oResponse.Headers.Location Is Nothing, Nothing, New Uri(oUrl, oResponse.Headers.Location)), .Redirects = New List(Of Uri)}
-            End Using
-        End Using
-    End Function
-
-    ''' <summary>
     ''' One call of ProbeInsert.asmx as a SOAP 1.1 (or 1.2) post; the answer's values by name
     ''' (the result and the ByRef parameters).
     ''' </summary>
@@ -167,7 +115,7 @@ Public Class ProbesTests
                 OpenCase(oClient, sSS_ID)
                 ' the case's Add Probe button
                 Assert.Equal("/Probe.aspx", oClient.PostBack(New Dictionary(Of String, String) From {{"btnAdd", "Add Probe"}}).Url.AbsolutePath)
-                Dim oPage As SitePage = PostFile(oClient, Face(1), "image/jpeg", "btnOk")
+                Dim oPage As SitePage = oClient.PostFile("txtFilename", Face(1), "image/jpeg", "btnOk")
                 Assert.True(oPage.Location IsNot Nothing, "no redirect; the page says: " & oPage.Text("lblError"))
                 Assert.Equal("/SessionDisplay.aspx", oPage.Location.AbsolutePath)
 
@@ -190,7 +138,7 @@ Public Class ProbesTests
             Try
                 OpenCase(oClient, sSS_ID)
                 oClient.Get("Probe.aspx")
-                Dim oPage As SitePage = PostFile(oClient, Encoding.ASCII.GetBytes("not an image"), "text/plain", "btnOk")
+                Dim oPage As SitePage = oClient.PostFile("txtFilename", Encoding.ASCII.GetBytes("not an image"), "text/plain", "btnOk")
                 Assert.Equal(HttpStatusCode.OK, oPage.Status)
                 Assert.Equal("Not a valid image.", oPage.Text("lblError"))
                 Assert.Equal(0, ProbeCount(sSS_ID))

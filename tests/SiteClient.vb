@@ -47,6 +47,23 @@ Public Class SiteClient
         Return Send(HttpMethod.Post, Page.FormAction(), New StringContent(sBody, Encoding.UTF8, "application/x-www-form-urlencoded"), Follow)
     End Function
 
+    ''' <summary>
+    ''' Posts the last page's form as a browser's multipart post: its fields, the named button, and
+    ''' Data as the file of the file input FileField. Redirects are not followed unless Follow is True.
+    ''' </summary>
+    Public Function PostFile(ByVal FileField As String, ByVal Data() As Byte, ByVal ContentType As String, ByVal Button As String,
+                             Optional ByVal Follow As Boolean = False) As SitePage
+        Dim oForm As New MultipartFormDataContent()
+        For Each kv In Page.FormFields()
+            oForm.Add(New StringContent(kv.Value), kv.Key)
+        Next
+        oForm.Add(New StringContent(Button), Button)
+        Dim oFile As New ByteArrayContent(Data)
+        oFile.Headers.ContentType = New Headers.MediaTypeHeaderValue(ContentType)
+        oForm.Add(oFile, FileField, "upload.jpg")
+        Return Send(HttpMethod.Post, Page.FormAction(), oForm, Follow)
+    End Function
+
     Private Function Send(ByVal Method As HttpMethod, ByVal Url As Uri, ByVal Content As HttpContent, ByVal Follow As Boolean) As SitePage
         Dim oRedirects As New List(Of Uri)
         Do
