@@ -186,6 +186,7 @@ Partial Public Class PrintDisplay
             Exit Function
         End If
         m_ReportData.ReportId = lReportId
+        Me.Session("Print_ReportID") = lReportId
         ' A zero id means the fill found no rows. ReportId is cleared so that a later
         ' CleanReportData takes its empty-id path and skips BlobsEmpty.
         If CInt(lReportId) = 0 Then
@@ -345,6 +346,7 @@ SetReportData_Error:
         lPageCount = m_ReportData.Print_NumPerPage
 
         'SS-56 print faceprint also with scores
+        GetPrintState()
         If m_PrintState.PrintType = "FRSession" Then
             oHTML.Parameter1 = m_PrintState.SS_ID
         End If

@@ -32,3 +32,11 @@
         }
     });
 })();
+
+// Print, PrintList, PrintDisplay, Report: the Print button prints the preview frame only.
+function printInline() {
+    var frame = document.getElementById("framePrint");
+    var win = frame && frame.contentWindow;
+    if (win) { win.focus(); win.print(); }
+    return false;
+}

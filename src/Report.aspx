@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Report.aspx.vb" Inherits="FacialRecognition.Report" %>
