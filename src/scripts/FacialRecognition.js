@@ -39,4 +39,8 @@ function printInline() {
     var win = frame && frame.contentWindow;
     if (win) { win.focus(); win.print(); }
     return false;
+// Sessions, Session: the delete, undelete and delete-session links and buttons go ahead only
+// when the user confirms.
+function fnConfirm() {
+    return window.confirm("Are you sure?");
 }
