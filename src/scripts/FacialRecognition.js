@@ -33,12 +33,6 @@
     });
 })();
 
-// Print, PrintList, PrintDisplay, Report: the Print button prints the preview frame only.
-function printInline() {
-    var frame = document.getElementById("framePrint");
-    var win = frame && frame.contentWindow;
-    if (win) { win.focus(); win.print(); }
-    return false;
 // Probe pages: ProbeAddMulti (the multi-file uploader), ProbeEdit (the image editor), VideoFrame
 // (the video capture control) and Enhancements (the desktop enhancement tool that reads the .dwfr
 // request). Each posts the same hidden fields, or calls the same ProbeInsert.asmx methods, as the
@@ -223,4 +217,12 @@ window.addEventListener("load", function () {
 // when the user confirms.
 function fnConfirm() {
     return window.confirm("Are you sure?");
+}
+
+// Print, PrintList, PrintDisplay, Report: the Print button prints the preview frame only.
+function printInline() {
+    var frame = document.getElementById("framePrint");
+    var win = frame && frame.contentWindow;
+    if (win) { win.focus(); win.print(); }
+    return false;
 }
