@@ -218,3 +218,11 @@ window.addEventListener("load", function () {
 function fnConfirm() {
     return window.confirm("Are you sure?");
 }
+
+// Print, PrintList, PrintDisplay, Report: the Print button prints the preview frame only.
+function printInline() {
+    var frame = document.getElementById("framePrint");
+    var win = frame && frame.contentWindow;
+    if (win) { win.focus(); win.print(); }
+    return false;
+}
