@@ -660,7 +660,7 @@ ProcError:
 
         'write the image into the images folder
         FileOpen(intFreeFile, strOrigFileName, OpenMode.Binary)
-        FilePut(intFreeFile, bytDataOrig)
+        FilePut(intFreeFile, bytData)
         FileClose()
 
         Session.Add("FaceLoaded", True)

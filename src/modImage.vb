@@ -259,7 +259,7 @@ ErrorHandler:
     End If
 
     ' NOW CROP...
-    Dim oTargetBmp As New System.Drawing.Bitmap(iTargetWidth, iTargetHeight, Image.PixelFormat)
+    Dim oTargetBmp As New System.Drawing.Bitmap(iTargetWidth, iTargetHeight)
     Dim oGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(oTargetBmp)
     Dim targetRect As New System.Drawing.Rectangle(0, 0, iTargetWidth, iTargetHeight)
     ' The source region is stretched to fill the whole target, so its shape is kept only when it

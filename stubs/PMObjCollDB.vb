@@ -16,11 +16,18 @@ Namespace PMObjCollDB
         ' An empty Identifier becomes the next number of the identifier sequence.
         Private Const NewIdentifier As String = "COALESCE(NULLIF(?, ''), CAST(nextval('object_collection_identifier_seq') AS text))"
 
-        ''' <summary>Creates a lineup (Search 0); its id comes back in OC_ID.</summary>
-        Public Function InsertCollEX2(ByVal Identifier As String, ByVal Description As String, ByVal Narrative As String,
+        ''' <summary>Creates a lineup (Search 0); its id comes back in OC_ID, its identifier (the next number when none is given) in Identifier.</summary>
+        Public Function InsertCollEX2(ByRef Identifier As String, ByVal Description As String, ByVal Narrative As String,
                                       ByVal Rows As Integer, ByVal Cols As Integer, ByVal SM_ID As String, ByVal SearchID As Integer,
                                       ByVal Matches As Integer, ByVal Universe As Integer, ByRef OC_ID As String) As Integer
-            Return InsertCollection(Identifier, Description, Narrative, Rows, Cols, SM_ID, 0, SearchID, Matches, Universe, Nothing, "", "", Nothing, OC_ID)
+            Dim nRc As Integer = InsertCollection(Identifier, Description, Narrative, Rows, Cols, SM_ID, 0, SearchID, Matches, Universe, Nothing, "", "", Nothing, OC_ID)
+            If nRc <> 0 Then Return nRc
+            Try
+                Identifier = Text(Value("SELECT [Identifier] FROM object_collections WHERE [OC_ID] = CAST(? AS uuid)", Id(OC_ID)))
+                Return 0
+            Catch ex As Exception
+                Return Fail(ex)
+            End Try
         End Function
 
         ''' <summary>Creates a lineup without search figures; its id comes back in OC_ID.</summary>

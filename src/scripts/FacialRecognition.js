@@ -266,7 +266,9 @@ function btnFind_onclick() {
     return typeof RetrieveSearchData === "function" ? RetrieveSearchData() : true;
 }
 
+// the lineup's images and the search form's criteria (kept by the server for the return)
 function fnUpdateLineupImageInfo() {
+    if (typeof RetrieveSearchData === "function") RetrieveSearchData();
     return LN.keep();
 }
 
@@ -340,10 +342,23 @@ function fnSwitchDB() {
     return false;
 }
 
-// Crop.aspx: a box dragged on the image is the crop (in the image's own pixels)
+// Crop.aspx: a box dragged on the image is the part to keep. The crop is sent in percent of the
+// unrotated image (left, top, right, bottom: modImage.Image_Crop), so the box is turned back by
+// the rotation shown and taken within the crop already made.
 function fnRetrieve_Crop_Values() {
-    var box = window.LNCrop;
-    document.getElementById("txtCropVal").value = box && box.w > 0 && box.h > 0 ? [box.x, box.y, box.w, box.h].join(",") : "";
+    var box = window.LNCrop, img = document.getElementById("fullimg"), q = {}, old, r, pts;
+    document.getElementById("txtCropVal").value = "";
+    if (!box || box.w < 2 || box.h < 2) return true;
+    img.getAttribute("src").replace(/[?&]\s*([^=&]+)=([^&]*)/g, function (m, k, v) { q[k.trim()] = parseInt(v, 10) || 0; });
+    old = q.X || q.Y || q.Width || q.Height ? [q.X, q.Y, q.Width, q.Height] : [0, 0, 100, 100];
+    r = q.Rotation || 0;
+    pts = [[box.x, box.y], [box.x + box.w, box.y + box.h]].map(function (p) {
+        var u = p[0] / img.naturalWidth, v = p[1] / img.naturalHeight, x = u, y = v;
+        if (r === 90) { x = v; y = 1 - u; } else if (r === 180) { x = 1 - u; y = 1 - v; } else if (r === 270) { x = 1 - v; y = u; }
+        return [old[0] + x * (old[2] - old[0]), old[1] + y * (old[3] - old[1])];
+    });
+    document.getElementById("txtCropVal").value = [Math.min(pts[0][0], pts[1][0]), Math.min(pts[0][1], pts[1][1]),
+        Math.max(pts[0][0], pts[1][0]), Math.max(pts[0][1], pts[1][1])].map(function (n) { return Math.max(0, Math.min(100, Math.round(n))); }).join(",");
     return true;
 }
 
@@ -353,7 +368,7 @@ window.addEventListener("load", function () {
     function at(e) {
         var r = img.getBoundingClientRect(), k = img.naturalWidth / r.width;
         return { x: Math.max(0, Math.min(img.naturalWidth, Math.round((e.clientX - r.left) * k))),
-                 y: Math.max(0, Math.min(img.naturalHeight, Math.round((e.clientY - r.top) * k))), k: k, r: r };
+                 y: Math.max(0, Math.min(img.naturalHeight, Math.round((e.clientY - r.top) * k))), k: k };
     }
     img.addEventListener("mousedown", function (e) { e.preventDefault(); start = at(e); });
     window.addEventListener("mousemove", function (e) {
@@ -364,6 +379,18 @@ window.addEventListener("load", function () {
             (b.w / p.k) + "px;height:" + (b.h / p.k) + "px";
     });
     window.addEventListener("mouseup", function () { start = null; });
+});
+
+// Options.aspx: only the settings of the chosen group show
+function fnOptionCategory(list) {
+    Array.prototype.forEach.call(document.querySelectorAll("tr.optReview, tr.optLineup, tr.optSearch"), function (tr) {
+        tr.style.display = tr.className === "opt" + list.value ? "" : "none";
+    });
+}
+
+window.addEventListener("load", function () {
+    var list = document.getElementById("lstOptionCategories");
+    if (list && document.getElementById("txtLineupRows")) fnOptionCategory(list);
 });
 
 // Zoom.aspx: the increment must be a number before the server grows or shrinks the image

@@ -1,0 +1,64 @@
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="FaceCrop.aspx.vb" Inherits="FacialRecognition.FaceCrop" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+    <title>Edit Face</title>
+    <meta http-equiv="Content-Type" content="text/html; charset=utf-8" />
+    <link rel="stylesheet" type="text/css" href="styles/FacialRecognition.css" />
+    <asp:Literal ID="StyleSheet" runat="server" />
+    <script type="text/javascript" src="scripts/FacialRecognition.js"></script>
+</head>
+<body class="bodyDefault">
+    <form id="frmFaceCrop" runat="server">
+        <input type="hidden" id="lblCropping" runat="server" />
+        <input type="hidden" id="txtImageData" runat="server" />
+        <input type="hidden" id="txtOriginalImageData" runat="server" />
+        <input type="hidden" id="txtImgManipulateOKCancel" runat="server" />
+        <input type="hidden" id="txtHatBeardAnnEnable" runat="server" />
+        <input type="hidden" id="txtPoseCorrectionEnable" runat="server" />
+        <input type="hidden" id="txtHatAnnDirectory" runat="server" />
+        <input type="hidden" id="txtBeardAnnDirectory" runat="server" />
+        <input type="hidden" id="txtMiscAnnDirectory" runat="server" />
+        <input type="hidden" id="txtAnnDirectory" runat="server" />
+        <input type="hidden" id="txtLeftEyeX" runat="server" />
+        <input type="hidden" id="txtLeftEyeY" runat="server" />
+        <input type="hidden" id="txtRightEyeX" runat="server" />
+        <input type="hidden" id="txtRightEyeY" runat="server" />
+        <input type="hidden" id="txtBMPEnabled" value="FALSE" />
+        <table id="tblImgManipulate" runat="server" class="tblControl">
+            <tr>
+                <td class="title">Edit the face</td>
+            </tr>
+            <tr>
+                <td><asp:Label ID="lblLoadingControl" runat="server" Text="Drag on the image to select the face, Crop; click an eye button, then the eye; Save." /></td>
+            </tr>
+            <tr>
+                <td class="imageEditTools">
+                    <input type="button" value="Rotate Left" onclick="fnImageEdit('rotate', -90);" />
+                    <input type="button" value="Rotate Right" onclick="fnImageEdit('rotate', 90);" />
+                    <input type="button" value="Mirror" onclick="fnImageEdit('mirror');" />
+                    <input type="button" value="Crop" onclick="fnImageEdit('crop');" />
+                    Brightness <input type="range" id="rngBrightness" min="-100" max="100" value="0" />
+                    Contrast <input type="range" id="rngContrast" min="-100" max="100" value="0" />
+                    <input type="button" value="Apply" onclick="fnImageEdit('filter');" />
+                    <input type="button" value="Left Eye" onclick="fnImageEdit('eye', 'Left');" />
+                    <input type="button" value="Right Eye" onclick="fnImageEdit('eye', 'Right');" />
+                    <input type="button" value="Original" onclick="fnImageEdit('original');" />
+                </td>
+            </tr>
+            <tr>
+                <td><canvas id="cnvImageEdit" class="imageEdit"></canvas></td>
+            </tr>
+            <tr>
+                <td>
+                    <input type="button" value="Save" class="button" onclick="fnImageEdit('save');" />
+                    <asp:Button ID="btnCtlReturn" runat="server" Text="Cancel" CssClass="button" />
+                </td>
+            </tr>
+            <tr>
+                <td><asp:Label ID="lblErrorCtl" runat="server" CssClass="lblError" /></td>
+            </tr>
+        </table>
+    </form>
+</body>
+</html>
