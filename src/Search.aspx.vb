@@ -453,6 +453,7 @@ SearchError:
         ' For screens where database is selected on search form, also capture the database that the 
         ' user selected so that it will still be the default in the list box after the screen is reset
         CurrentD_ID = txttempD_ID.Value
+        Session("SearchD_ID") = CurrentD_ID
         GetSearchSessionState()
 
         iReturn = Reset_Search()

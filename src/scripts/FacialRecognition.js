@@ -32,3 +32,15 @@
         }
     });
 })();
+
+// Search.aspx: the result pager's Previous/Next image buttons post back through the hidden
+// LinkButtons PrevImage and NextImage.
+function HandlePrevClick() {
+    __doPostBack("PrevImage", "");
+    return false;
+}
+
+function HandleNextClick() {
+    __doPostBack("NextImage", "");
+    return false;
+}

@@ -1,0 +1,170 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' Issue 9's jobs through the running site: the criteria search of Search.aspx (run by
+''' SearchSearching.aspx), the lineup search run by SearchMessage.aspx, the relational search of
+''' SearchRelational.aspx, and the results' links to the record pages. The criteria are posted in
+''' txttempXMLData as the search form's RetrieveSearchData packs them (record XML, see PMXML).
+''' </summary>
+Public Class SearchTests
+
+    Private Const Mugshots As String = "{00000000-0000-0000-0002-000000000001}"
+    Private Const Arrests As String = "{00000000-0000-0000-0002-000000000002}"
+    Private Const SmithJohn As String = "00000000-0000-0000-0005-000000000001"
+    Private Const JonesMary As String = "00000000-0000-0000-0005-000000000002"
+    Private Const SmithRobert As String = "00000000-0000-0000-0005-000000000003"
+    Private Const BrownLinda As String = "00000000-0000-0000-0005-000000000004"
+
+    ''' <summary>Logs on and opens the search page.</summary>
+    Private Shared Function OpenSearch(ByVal Client As SiteClient) As SitePage
+        Client.LogOn("ADMIN", "admin")
+        Dim oPage As SitePage = Client.Get("Search.aspx")
+        Assert.Equal(HttpStatusCode.OK, oPage.Status)
+        Assert.Equal(Mugshots, oPage.FormFields()("txttempD_ID"))
+        Return oPage
+    End Function
+
+    ''' <summary>Find on the search page with these criteria; SearchSearching runs it and returns to Search.aspx.</summary>
+    Private Shared Function Find(ByVal Client As SiteClient, ByVal Criteria As String) As SitePage
+        Dim oPage As SitePage = Client.PostBack(New Dictionary(Of String, String) From {
+            {"txttempXMLData", "<Record>" & Criteria & "</Record>"}, {"btnSearch", "Find"}})
+        Assert.Equal(HttpStatusCode.OK, oPage.Status)
+        Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
+        Return oPage
+    End Function
+
+    ''' <summary>The records the shown results open (their "Data and Images" links), in order.</summary>
+    Private Shared Function Found(ByVal Page As SitePage) As List(Of String)
+        Return Regex.Matches(Page.Html, "href=""DataImage\.aspx\?R_ID=([^&""]+)&(?:amp;)?D_ID=").Cast(Of Match)().
+            Select(Function(m) m.Groups(1).Value.ToUpperInvariant()).ToList()
+    End Function
+
+    <Fact>
+    Public Sub LastNameFindsExactlyTheSeededRecords()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                Dim oPage As SitePage = Find(oClient, "<Field Tag=""LastName""><Value>SMITH</Value></Field>")
+                Assert.Equal({SmithJohn, SmithRobert}, Found(oPage))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CodedFieldAndDateRangeFindTheExpectedRecords()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                Dim oPage As SitePage = Find(oClient, "<Field Tag=""Race""><Code Value=""W"" On=""1""/><Code Value=""B"" On=""0""/></Field>" &
+                                                      "<Field Tag=""DOB""><Value1>1970-01-01</Value1><Value2>1990-12-31</Value2></Field>")
+                Assert.Equal({SmithJohn, BrownLinda}, Found(oPage))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The lineup's search: Review.aspx hands the criteria to SearchMessage.aspx, which runs them and returns.</summary>
+    <Fact>
+    Public Sub NoMatchShowsNoMatches()
+        Using oClient As New SiteClient()
+            Try
+                oClient.LogOn("ADMIN", "admin")
+                oClient.Get("Lineup.aspx")
+                oClient.Get("Review.aspx")
+                Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txttempXMLData", "<Record><Field Tag=""LastName""><Value>NOSUCHNAME</Value></Field></Record>"},
+                    {"txttempImageCategory", "FaceFront"}})
+                ' the wait page first, which reloads itself to run the search
+                Assert.EndsWith("/SearchMessage.aspx", oPage.Url.AbsolutePath)
+                Assert.Contains("url=SearchMessage.aspx?SearchStatus=True&SearchType=Lineup", oPage.Html)
+
+                oPage = oClient.Get("SearchMessage.aspx?SearchStatus=True&SearchType=Lineup")
+                Assert.EndsWith("/Review.aspx", oPage.Url.AbsolutePath)
+                Assert.Equal("No matches.", oPage.Text("lblError"))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RelationalSearchFindsTheParentOfTheRelatedRecord()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                ' the form's link to the Arrests database
+                Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txttempXMLData", "<Record/>"}, {"txttempRelational", Arrests & ";Arrests"}}, EventTarget:="RelationalClick")
+                Assert.EndsWith("/SearchRelational.aspx", oPage.Url.AbsolutePath)
+                Assert.Equal("Arrests", oPage.Text("lblDBDesc"))
+                Assert.Equal(Arrests, oPage.FormFields()("txttempD_ID"))
+
+                ' only SMITH JOHN has an assault arrest; Find goes back to the search
+                oPage = oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txttempXMLData", "<Record><Field Tag=""Charge""><Code Value=""ASSAULT""/></Field></Record>"}, {"btnFind", "Find"}})
+                Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
+
+                oPage = Find(oClient, "")
+                Assert.Equal({SmithJohn}, Found(oPage))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResultOpensItsRecordPage()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                Dim oPage As SitePage = Find(oClient, "<Field Tag=""FirstName""><Value>MARY</Value></Field>")
+                Assert.Equal({JonesMary}, Found(oPage))
+
+                Dim sLink As String = WebUtility.HtmlDecode(Regex.Match(oPage.Html, "href=""(DataImage\.aspx\?[^""]+)""").Groups(1).Value)
+                Assert.EndsWith("&ReturnPage=Search.aspx", sLink)
+                oPage = oClient.Get(sLink)
+                Assert.Equal(HttpStatusCode.OK, oPage.Status)
+                Assert.EndsWith("/DataImage.aspx", oPage.Url.AbsolutePath)
+                Assert.Contains("JONES", oPage.Html)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Reset before any Find: the emptied search runs on the shown database and finds every record.</summary>
+    <Fact>
+    Public Sub ResetBeforeAnySearchFindsEveryRecord()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnReset", "Reset"}})
+                Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
+                Assert.Equal(6, Found(oPage).Count)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A value a date field cannot take is refused with the field's prompt, and nothing is searched.</summary>
+    <Fact>
+    Public Sub InvalidDateIsRefused()
+        Using oClient As New SiteClient()
+            Try
+                OpenSearch(oClient)
+                Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txttempXMLData", "<Record><Field Tag=""DOB""><Value1>not a date</Value1><Value2></Value2></Field></Record>"}, {"btnSearch", "Find"}})
+                Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
+                Assert.Empty(oPage.Redirects)
+                Assert.Equal("Date of Birth's first value is not a valid date.", oPage.Text("lblError"))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+End Class
