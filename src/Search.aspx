@@ -40,7 +40,7 @@
             </tr>
             <tr>
                 <td class="searchForm"><iframe id="frameForm" runat="server" name="frameForm" frameborder="0"></iframe></td>
-                <td class="searchResults"><asp:Table ID="tblImages" runat="server" CssClass="tblImages" /></td>
+                <td class="searchResults"><asp:Table ID="tblImages" runat="server" CssClass="tblSearchImages" /></td>
             </tr>
         </table>
     </form>

@@ -30,19 +30,6 @@ Public Class clsBasePage
     End Sub
 
     ''' <summary>
-    ''' A Response.Redirect(url, True) ends the request by aborting the thread. On Mono an
-    ''' On Error GoTo handler around it catches that abort and rethrows it as a new exception
-    ''' (on .NET the abort passes through); a page already redirecting ends as that redirect.
-    ''' </summary>
-    Protected Overrides Sub OnError(ByVal e As EventArgs)
-        If Response.IsRequestBeingRedirected Then
-            Server.ClearError()
-            Exit Sub
-        End If
-        MyBase.OnError(e)
-    End Sub
-
-    ''' <summary>
     ''' Writes a mark to the ASP.NET page trace (seen only where tracing is turned on).
     ''' </summary>
     Public Sub DebugMark(ByVal Message As String)

@@ -1,3 +1,4 @@
+Imports System.Data.Odbc
 Imports System.Net
 Imports System.Text.RegularExpressions
 
@@ -13,8 +14,28 @@ Public Class SearchTests
     Private Const Arrests As String = "{00000000-0000-0000-0002-000000000002}"
     Private Const SmithJohn As String = "00000000-0000-0000-0005-000000000001"
     Private Const JonesMary As String = "00000000-0000-0000-0005-000000000002"
-    Private Const SmithRobert As String = "00000000-0000-0000-0005-000000000003"
-    Private Const BrownLinda As String = "00000000-0000-0000-0005-000000000004"
+
+    ''' <summary>The seeded Mugshots records (R_ID, upper case, sorted) with a front face whose values pass the condition on v(tag).</summary>
+    Private Shared Function Seeded(ByVal Condition As String) As List(Of String)
+        Dim oIds As New List(Of String)
+        Using oConn As OdbcConnection = TestData.Db(), oCmd As New OdbcCommand(
+            "SELECT DISTINCT upper(r.""R_ID""::text) FROM records r JOIN objects o ON o.""R_ID"" = r.""R_ID"" " &
+            "JOIN object_categories c ON c.""C_ID"" = o.""C_ID"" AND c.""Code"" = 'FaceFront' " &
+            "WHERE r.""D_ID"" = '00000000-0000-0000-0002-000000000001' AND " &
+            Regex.Replace(Condition, "v\((\w+)\)", "(SELECT ""Value"" FROM record_values WHERE ""R_ID"" = r.""R_ID"" AND ""Tag"" = '$1')") &
+            " ORDER BY 1", oConn)
+            Using oReader As OdbcDataReader = oCmd.ExecuteReader()
+                While oReader.Read()
+                    oIds.Add(oReader.GetString(0))
+                End While
+            End Using
+        End Using
+        Return oIds
+    End Function
+
+    Private Shared Function Sorted(ByVal Ids As List(Of String)) As List(Of String)
+        Return Ids.OrderBy(Function(s) s, StringComparer.Ordinal).ToList()
+    End Function
 
     ''' <summary>Logs on and opens the search page.</summary>
     Private Shared Function OpenSearch(ByVal Client As SiteClient) As SitePage
@@ -46,7 +67,8 @@ Public Class SearchTests
             Try
                 OpenSearch(oClient)
                 Dim oPage As SitePage = Find(oClient, "<Field Tag=""LastName""><Value>SMITH</Value></Field>")
-                Assert.Equal({SmithJohn, SmithRobert}, Found(oPage))
+                Assert.Contains(SmithJohn, Found(oPage))
+                Assert.Equal(Seeded("v(LastName) = 'SMITH'"), Sorted(Found(oPage)))
             Finally
                 oClient.LogOff()
             End Try
@@ -60,7 +82,8 @@ Public Class SearchTests
                 OpenSearch(oClient)
                 Dim oPage As SitePage = Find(oClient, "<Field Tag=""Race""><Code Value=""W"" On=""1""/><Code Value=""B"" On=""0""/></Field>" &
                                                       "<Field Tag=""DOB""><Value1>1970-01-01</Value1><Value2>1990-12-31</Value2></Field>")
-                Assert.Equal({SmithJohn, BrownLinda}, Found(oPage))
+                Assert.Contains(SmithJohn, Found(oPage))
+                Assert.Equal(Seeded("v(Race) = 'W' AND v(DOB)::date BETWEEN '1970-01-01' AND '1990-12-31'"), Sorted(Found(oPage)))
             Finally
                 oClient.LogOff()
             End Try
@@ -103,13 +126,15 @@ Public Class SearchTests
                 Assert.Equal("Arrests", oPage.Text("lblDBDesc"))
                 Assert.Equal(Arrests, oPage.FormFields()("txttempD_ID"))
 
-                ' only SMITH JOHN has an assault arrest; Find goes back to the search
+                ' SMITH JOHN has an assault arrest; Find goes back to the search
                 oPage = oClient.PostBack(New Dictionary(Of String, String) From {
                     {"txttempXMLData", "<Record><Field Tag=""Charge""><Code Value=""ASSAULT""/></Field></Record>"}, {"btnFind", "Find"}})
                 Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
 
                 oPage = Find(oClient, "")
-                Assert.Equal({SmithJohn}, Found(oPage))
+                Assert.Contains(SmithJohn, Found(oPage))
+                Assert.Equal(Seeded("EXISTS (SELECT 1 FROM records a JOIN record_values rv ON rv.""R_ID"" = a.""R_ID"" AND rv.""Tag"" = 'Charge' " &
+                                    "WHERE a.""Parent_R_ID"" = r.""R_ID"" AND rv.""Value"" = 'ASSAULT')"), Sorted(Found(oPage)))
             Finally
                 oClient.LogOff()
             End Try
@@ -122,7 +147,8 @@ Public Class SearchTests
             Try
                 OpenSearch(oClient)
                 Dim oPage As SitePage = Find(oClient, "<Field Tag=""FirstName""><Value>MARY</Value></Field>")
-                Assert.Equal({JonesMary}, Found(oPage))
+                Assert.Equal(Seeded("v(FirstName) = 'MARY'"), Sorted(Found(oPage)))
+                Assert.Equal(JonesMary, Found(oPage)(0))
 
                 Dim sLink As String = WebUtility.HtmlDecode(Regex.Match(oPage.Html, "href=""(DataImage\.aspx\?[^""]+)""").Groups(1).Value)
                 Assert.EndsWith("&ReturnPage=Search.aspx", sLink)
@@ -144,7 +170,8 @@ Public Class SearchTests
                 OpenSearch(oClient)
                 Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnReset", "Reset"}})
                 Assert.EndsWith("/Search.aspx", oPage.Url.AbsolutePath)
-                Assert.Equal(6, Found(oPage).Count)
+                ' the first page: 2 rows of 4
+                Assert.Equal(Math.Min(8, Seeded("TRUE").Count), Found(oPage).Count)
             Finally
                 oClient.LogOff()
             End Try

@@ -42,6 +42,9 @@ function HandlePrevClick() {
 
 function HandleNextClick() {
     __doPostBack("NextImage", "");
+    return false;
+}
+
 // Probe pages: ProbeAddMulti (the multi-file uploader), ProbeEdit (the image editor), VideoFrame
 // (the video capture control) and Enhancements (the desktop enhancement tool that reads the .dwfr
 // request). Each posts the same hidden fields, or calls the same ProbeInsert.asmx methods, as the
