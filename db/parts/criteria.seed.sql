@@ -1,9 +1,5 @@
--- Seed rows for the criteria search.
--- The Mugshots form's link to a relational search of its Arrests (records.seed.sql may add the
--- same field; whichever runs first stands).
-INSERT INTO fields ("D_ID", "Tag", "Prompt", "FieldTypeCode", "CT_ID", "Rel_D_ID", "InsUpd", "Position") VALUES
-    ('00000000-0000-0000-0002-000000000001', 'Arrests', 'Arrests', 'RelationalList', NULL, '00000000-0000-0000-0002-000000000002', 0, 8)
-ON CONFLICT DO NOTHING;
+-- Seed rows for the criteria search. (The Mugshots form's link to a relational search of its
+-- Arrests, a RelationalList field, comes with db/parts/records.seed.sql.)
 
 -- a custom image search offered by the lineup's custom-search list (type 0): the same matches,
 -- newest record first
