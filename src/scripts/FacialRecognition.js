@@ -32,3 +32,75 @@
         }
     });
 })();
+
+// Compare.aspx and Chart.aspx: the face compare and chart controls. The page puts both images in
+// hidden fields as hex text (two hex digits a byte); the script shows them and posts the same
+// hidden fields the control would: txtFaceCompareOKCancel "OK" (back to the case) or "ERROR" with
+// txtRedirect "REDIRECT" (on to the plain side-by-side page); txtChartOKCancel "OK" with the
+// annotations and eye positions (pixels of the picture), or "CANCEL".
+function fnHexImage(hex) {
+    var s = "";
+    for (var i = 0; i + 1 < hex.length; i += 2) s += String.fromCharCode(parseInt(hex.substr(i, 2), 16));
+    return "data:image/jpeg;base64," + btoa(s);
+}
+
+function fnPostFields(values) {
+    for (var id in values) document.getElementById(id).value = values[id];
+    document.forms[0].submit();
+}
+
+// shows the control's rows when the page asks for it (Flag = Value) and both images came
+function fnShowControl(flag, value, images, rows) {
+    var f = document.getElementById(flag);
+    if (!f || f.value !== value) return false;
+    for (var img in images) {
+        var hex = document.getElementById(images[img]).value;
+        if (!hex) return false;
+        document.getElementById(img).src = fnHexImage(hex);
+    }
+    for (var i = 0; i < rows.length; i++) document.getElementById(rows[i]).className = "";
+    var loading = document.getElementById("lblLoadingControl");
+    if (loading) loading.style.display = "none";
+    return true;
+}
+
+function fnFaceCompareDone(ok) {
+    fnPostFields({ txtFaceCompareOKCancel: ok ? "OK" : "ERROR", txtRedirect: ok ? "" : "REDIRECT" });
+}
+
+function fnChartShowEyes(who) {
+    var v = function (id) { return document.getElementById("txt" + who + id).value; };
+    document.getElementById("lbl" + "Chart" + who + "Eyes").innerHTML =
+        "Right eye " + v("RightEyeX") + ", " + v("RightEyeY") + " &nbsp; Left eye " + v("LeftEyeX") + ", " + v("LeftEyeY");
+}
+
+function fnChartEye(e, who) {
+    var img = e.target, r = img.getBoundingClientRect();
+    var x = Math.round((e.clientX - r.left) * img.naturalWidth / r.width);
+    var y = Math.round((e.clientY - r.top) * img.naturalHeight / r.height);
+    var eye = x < img.naturalWidth / 2 ? "RightEye" : "LeftEye";
+    document.getElementById("txt" + who + eye + "X").value = x;
+    document.getElementById("txt" + who + eye + "Y").value = y;
+    fnChartShowEyes(who);
+}
+
+function fnChartDone(ok) {
+    if (!ok) { fnPostFields({ txtChartOKCancel: "CANCEL" }); return; }
+    fnPostFields({
+        txtProbeAnnotations: document.getElementById("txtChartProbeNotes").value,
+        txtGalleryAnnotations: document.getElementById("txtChartGalleryNotes").value,
+        txtChartOKCancel: "OK"
+    });
+}
+
+window.addEventListener("load", function () {
+    fnShowControl("lblComparing", "COMPARING", { imgCompareLeft: "txtImageLeftData", imgCompareRight: "txtImageRightData" },
+        ["rowFaceCompare", "rowFaceCompareButtons"]);
+    if (fnShowControl("lblCharting", "CHARTING", { imgChartProbe: "txtProbeImageData", imgChartGallery: "txtGalleryImageData" },
+        ["rowChart", "rowChartButtons"])) {
+        document.getElementById("txtChartProbeNotes").value = document.getElementById("txtProbeAnnotations").value;
+        document.getElementById("txtChartGalleryNotes").value = document.getElementById("txtGalleryAnnotations").value;
+        fnChartShowEyes("Probe");
+        fnChartShowEyes("Gallery");
+    }
+});

@@ -1,0 +1,1 @@
+SideBySide.aspx
