@@ -495,6 +495,7 @@ ProcError:
             Result = oFRDB.MarkedInsert(m_Session.SS_ID, m_Result.O_ID, Score, m_Result.R_ID, m_Result.D_ID, LastError)
 
         End If
+        m_Session.GetCombinedResults(5).ReQueryNeeded = True
 
     End Sub
 

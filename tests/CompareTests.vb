@@ -50,6 +50,10 @@ Public Class CompareTests
                 Assert.Contains(FaceJohn, ImageSource(oPage, "ResultImage"))
                 Assert.Equal("Face Match", oPage.Text("lblDescription"))
                 Assert.Equal("1 of 3", oPage.Text("cellStatus"))
+
+                oPage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnPrint", "Print"}}, Follow:=False)
+                Assert.Equal("/Print.aspx", oPage.Location.AbsolutePath)
+                Assert.Contains("PrintReturnPage=SideBySideRow&PrintType=ComparisonPrint&O_ID1={" & ProbeImage & "}&O_ID2={" & FaceJohn & "}", oPage.Location.OriginalString, StringComparison.OrdinalIgnoreCase)
             Finally
                 oClient.LogOff()
             End Try
@@ -152,14 +156,18 @@ Public Class CompareTests
     End Sub
 
     <Fact>
-    Public Sub ResultMarkedBesideItsProbeIsInTheReviewList()
+    Public Sub ResultMarkedInTheRowIsInTheReviewListSeenBefore()
         Using oClient As New SiteClient()
             Try
                 OpenCase(oClient)
-                oClient.Get("SideBySideOne.aspx?SS_ID=" & CaseId & "&FP_ID=" & ProbeId & "&DF_ID=&O_ID=" & FacePeter & "&ResultType=1")
+                Dim sReview As String = "SideBySide.aspx?SS_ID=" & CaseId & "&FP_ID=" & ProbeId & "&Type=5"
+                Assert.Equal("", oClient.Get(sReview).Text("cellStatus"))
+
+                oClient.Get(RowUrl)
+                oClient.PostBack(ImageButton("btnNext"))
                 oClient.PostBack(New Dictionary(Of String, String) From {{"btnMark", "Mark for Review"}})
 
-                Dim oPage As SitePage = oClient.Get("SideBySide.aspx?SS_ID=" & CaseId & "&FP_ID=" & ProbeId & "&Type=5")
+                Dim oPage As SitePage = oClient.Get(sReview)
                 Assert.Equal("1 of 1", oPage.Text("cellStatus"))
                 Assert.Contains(FacePeter, ImageSource(oPage, "ResultImage"))
 
