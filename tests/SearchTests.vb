@@ -15,11 +15,11 @@ Public Class SearchTests
     Private Const SmithJohn As String = "00000000-0000-0000-0005-000000000001"
     Private Const JonesMary As String = "00000000-0000-0000-0005-000000000002"
 
-    ''' <summary>The seeded Mugshots records (R_ID, upper case, sorted) with a front face whose values pass the condition on v(tag).</summary>
+    ''' <summary>The R_IDs (upper case, sorted) of the seeded Mugshots front faces whose records pass the condition on v(tag): one a result.</summary>
     Private Shared Function Seeded(ByVal Condition As String) As List(Of String)
         Dim oIds As New List(Of String)
         Using oConn As OdbcConnection = TestData.Db(), oCmd As New OdbcCommand(
-            "SELECT DISTINCT upper(r.""R_ID""::text) FROM records r JOIN objects o ON o.""R_ID"" = r.""R_ID"" " &
+            "SELECT upper(r.""R_ID""::text) FROM records r JOIN objects o ON o.""R_ID"" = r.""R_ID"" " &
             "JOIN object_categories c ON c.""C_ID"" = o.""C_ID"" AND c.""Code"" = 'FaceFront' " &
             "WHERE r.""D_ID"" = '00000000-0000-0000-0002-000000000001' AND " &
             Regex.Replace(Condition, "v\((\w+)\)", "(SELECT ""Value"" FROM record_values WHERE ""R_ID"" = r.""R_ID"" AND ""Tag"" = '$1')") &
