@@ -29,6 +29,8 @@ Namespace PMXML
                     Return ""
                 End If
                 PMRecordDB.Connect(RecordDB, Me)
+                ' the callers set no connection on this object: it reads related databases' names through the record's
+                PMRecordDB.Connect(Me, RecordDB)
                 RecordDB.D_ID = Record.D_ID
                 If RecordDB.Init() <> 0 Then
                     Fail(RecordDB.LastError)
