@@ -60,9 +60,11 @@
     </html>
   </xsl:template>
 
-  <!-- one field: its prompt and its input (search) or value (display) -->
+  <!-- one field: its prompt and its input (search) or value (display); a search leaves out the fields it
+       gave no value to fill (those it does not search on) -->
   <xsl:template match="Field">
     <xsl:param name="Width" select="''"/>
+    <xsl:if test="not($Search) or * or @Database or @Type = 'SingleSelectList' or @Type = 'MultiSelectList'">
     <tr class="tfRow">
       <td class="tfPrompt"><label for="tf_{@Tag}"><xsl:value-of select="@Prompt"/></label></td>
       <td class="tfInput">
@@ -113,6 +115,7 @@
         </xsl:choose>
       </td>
     </tr>
+    </xsl:if>
   </xsl:template>
 
   <xsl:template name="SearchInput">
