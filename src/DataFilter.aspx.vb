@@ -429,7 +429,7 @@ PageLoadError:
             tempCol.Add(m_DBLevel, relD_ID)
         End If
 
-        Response.Redirect("DataFilterRelational.aspx?D_ID=" & relD_ID, False)
+        Response.Redirect("DataFilterRelational.aspx?D_ID=" & relD_ID, True)
 
         Exit Sub
 

@@ -284,7 +284,7 @@ RetrieveDBInfo_Err:
         End If
 
         ' Reloading by D_ID lets Page_Load find the new level by its collection key.
-        Response.Redirect("DataFilterRelational.aspx?D_ID=" & Server.UrlEncode(D_ID), False)
+        Response.Redirect("DataFilterRelational.aspx?D_ID=" & Server.UrlEncode(D_ID), True)
         ' Keeps execution from falling into the error handler below.
         Return
 Relational_Click_Err:

@@ -1,4 +1,3 @@
-Imports System.Data.Odbc
 Imports System.Drawing
 Imports System.IO
 Imports System.Net
@@ -43,19 +42,9 @@ Public Class RecordsTests
         Return oHttp.GetByteArrayAsync(New Uri(SiteClient.BaseUrl, Path)).Result
     End Function
 
-    ''' <summary>A value from the site's database (the test script's DB_NAME, else mugshot).</summary>
+    ''' <summary>A value from the site's database, as text.</summary>
     Private Shared Function Scalar(ByVal Sql As String, ByVal ParamArray Args() As Object) As String
-        Dim sDatabase As String = Environment.GetEnvironmentVariable("DB_NAME")
-        If String.IsNullOrEmpty(sDatabase) Then sDatabase = "mugshot"
-        Using oConn As New OdbcConnection("Driver={PostgreSQL Unicode};Server=localhost;Port=5432;Database=" & sDatabase & ";Uid=PELLETO;Pwd=<DB_PASSWORD>")
-            oConn.Open()
-            Using oCmd As New OdbcCommand(Sql, oConn)
-                For Each oArg As Object In Args
-                    oCmd.Parameters.AddWithValue("p" & oCmd.Parameters.Count, oArg)
-                Next
-                Return Convert.ToString(oCmd.ExecuteScalar())
-            End Using
-        End Using
+        Return Convert.ToString(TestData.Cell(Sql, Args))
     End Function
 
     ''' <summary>The case's combined results: "count|sexes".</summary>
