@@ -19,8 +19,7 @@
         <asp:LinkButton ID="PrevImage" runat="server" CssClass="hidden" Text="Previous" OnClick="PrevImage_Click" />
         <table id="tblControl" runat="server" class="tblSearch">
             <tr>
-                <td><img id="Logo" runat="server" src="graphics/dwplogo.png" alt="" /></td>
-                <td class="title">Search</td>
+                <td colspan="2"><img id="Logo" runat="server" src="graphics/dwplogo.png" alt="" /> <span class="title">Search</span></td>
             </tr>
             <tr>
                 <td colspan="2">

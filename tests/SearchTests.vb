@@ -155,7 +155,13 @@ Public Class SearchTests
                 oPage = oClient.Get(sLink)
                 Assert.Equal(HttpStatusCode.OK, oPage.Status)
                 Assert.EndsWith("/DataImage.aspx", oPage.Url.AbsolutePath)
-                Assert.Contains("JONES", oPage.Html)
+                ' the record's values are in the data frame's form frame
+                For Each sFrame As String In {"data1", "ctlDataDisplay_data1"}
+                    Dim m As Match = Regex.Match(oPage.Html, "<iframe\b[^>]*\bid=""" & sFrame & """[^>]*\bsrc=""([^""]*)""")
+                    Assert.True(m.Success, "no frame " & sFrame)
+                    oPage = oClient.Get(New Uri(oPage.Url, WebUtility.HtmlDecode(m.Groups(1).Value)).PathAndQuery)
+                Next
+                Assert.Equal("JONES", oPage.Text("tf_LastName"))
             Finally
                 oClient.LogOff()
             End Try
