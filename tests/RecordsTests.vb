@@ -1,8 +1,6 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Net
-Imports System.Net.Http
-Imports System.Reflection
 Imports System.Text.RegularExpressions
 
 ''' <summary>
@@ -34,12 +32,6 @@ Public Class RecordsTests
         Dim oList As Match = Regex.Match(Page.Html, "<select\b[^>]*id=""" & Id & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
         Assert.True(oList.Success, "no list " & Id)
         Return (From m As Match In Regex.Matches(oList.Groups(1).Value, "<option value=""([^""]*)"" selected") Select m.Groups(1).Value).ToArray()
-    End Function
-
-    ''' <summary>The bytes of a page of the site, in the client's session.</summary>
-    Private Shared Function Bytes(ByVal Client As SiteClient, ByVal Path As String) As Byte()
-        Dim oHttp As HttpClient = DirectCast(GetType(SiteClient).GetField("m_Http", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Client), HttpClient)
-        Return oHttp.GetByteArrayAsync(New Uri(SiteClient.BaseUrl, Path)).Result
     End Function
 
     ''' <summary>A value from the site's database, as text.</summary>
@@ -114,7 +106,7 @@ Public Class RecordsTests
         Using oClient As New SiteClient()
             Try
                 oClient.LogOn("ADMIN", "admin")
-                Dim abThumb As Byte() = Bytes(oClient, "ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=1")
+                Dim abThumb As Byte() = oClient.GetBytes("ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=1")
                 Assert.Equal({CByte(&HFF), CByte(&HD8)}, abThumb.Take(2).ToArray())
                 Using oImage As Image = Image.FromStream(New MemoryStream(abThumb))
                     Assert.Equal(New Size(100, 125), oImage.Size)
@@ -132,8 +124,8 @@ Public Class RecordsTests
         Using oClient As New SiteClient()
             Try
                 oClient.LogOn("ADMIN", "admin")
-                Using oFull As Image = Image.FromStream(New MemoryStream(Bytes(oClient, "ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=0"))),
-                      oTurned As Image = Image.FromStream(New MemoryStream(Bytes(oClient, "ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=0&Rotation=90")))
+                Using oFull As Image = Image.FromStream(New MemoryStream(oClient.GetBytes("ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=0"))),
+                      oTurned As Image = Image.FromStream(New MemoryStream(oClient.GetBytes("ImageStream.aspx?O_ID=" & SmithJohnFront & "&View=0&Rotation=90")))
                     Assert.Equal(New Size(oFull.Height, oFull.Width), oTurned.Size)
                     Assert.NotEqual(oFull.Width, oFull.Height)
                 End Using

@@ -64,6 +64,11 @@ Public Class SiteClient
         Return Send(HttpMethod.Post, Page.FormAction(), oForm, Follow)
     End Function
 
+    ''' <summary>The bytes of a page of the site (an image, say), in this client's session.</summary>
+    Public Function GetBytes(ByVal Path As String) As Byte()
+        Return m_Http.GetByteArrayAsync(New Uri(BaseUrl, Path)).Result
+    End Function
+
     Private Function Send(ByVal Method As HttpMethod, ByVal Url As Uri, ByVal Content As HttpContent, ByVal Follow As Boolean) As SitePage
         Dim oRedirects As New List(Of Uri)
         Do
