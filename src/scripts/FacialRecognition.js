@@ -385,6 +385,75 @@ window.addEventListener("load", function () {
 function fnOptionCategory(list) {
     Array.prototype.forEach.call(document.querySelectorAll("tr.optReview, tr.optLineup, tr.optSearch"), function (tr) {
         tr.style.display = tr.className === "opt" + list.value ? "" : "none";
+// Search.aspx: the result pager's Previous/Next image buttons post back through the hidden
+// LinkButtons PrevImage and NextImage.
+function HandlePrevClick() {
+    __doPostBack("PrevImage", "");
+    return false;
+}
+
+function HandleNextClick() {
+    __doPostBack("NextImage", "");
+    return false;
+}
+
+// Compare.aspx and Chart.aspx: the face compare and chart controls. The page puts both images in
+// hidden fields as hex text (two hex digits a byte); the script shows them and posts the same
+// hidden fields the control would: txtFaceCompareOKCancel "OK" (back to the case) or "ERROR" with
+// txtRedirect "REDIRECT" (on to the plain side-by-side page); txtChartOKCancel "OK" with the
+// annotations and eye positions (pixels of the picture), or "CANCEL".
+function fnHexImage(hex) {
+    var s = "";
+    for (var i = 0; i + 1 < hex.length; i += 2) s += String.fromCharCode(parseInt(hex.substr(i, 2), 16));
+    return "data:image/jpeg;base64," + btoa(s);
+}
+
+function fnPostFields(values) {
+    for (var id in values) document.getElementById(id).value = values[id];
+    document.forms[0].submit();
+}
+
+// shows the control's rows when the page asks for it (Flag = Value) and both images came
+function fnShowControl(flag, value, images, rows) {
+    var f = document.getElementById(flag);
+    if (!f || f.value !== value) return false;
+    for (var img in images) {
+        var hex = document.getElementById(images[img]).value;
+        if (!hex) return false;
+        document.getElementById(img).src = fnHexImage(hex);
+    }
+    for (var i = 0; i < rows.length; i++) document.getElementById(rows[i]).className = "";
+    var loading = document.getElementById("lblLoadingControl");
+    if (loading) loading.style.display = "none";
+    return true;
+}
+
+function fnFaceCompareDone(ok) {
+    fnPostFields({ txtFaceCompareOKCancel: ok ? "OK" : "ERROR", txtRedirect: ok ? "" : "REDIRECT" });
+}
+
+function fnChartShowEyes(who) {
+    var v = function (id) { return document.getElementById("txt" + who + id).value; };
+    document.getElementById("lbl" + "Chart" + who + "Eyes").innerHTML =
+        "Right eye " + v("RightEyeX") + ", " + v("RightEyeY") + " &nbsp; Left eye " + v("LeftEyeX") + ", " + v("LeftEyeY");
+}
+
+function fnChartEye(e, who) {
+    var img = e.target, r = img.getBoundingClientRect();
+    var x = Math.round((e.clientX - r.left) * img.naturalWidth / r.width);
+    var y = Math.round((e.clientY - r.top) * img.naturalHeight / r.height);
+    var eye = x < img.naturalWidth / 2 ? "RightEye" : "LeftEye";
+    document.getElementById("txt" + who + eye + "X").value = x;
+    document.getElementById("txt" + who + eye + "Y").value = y;
+    fnChartShowEyes(who);
+}
+
+function fnChartDone(ok) {
+    if (!ok) { fnPostFields({ txtChartOKCancel: "CANCEL" }); return; }
+    fnPostFields({
+        txtProbeAnnotations: document.getElementById("txtChartProbeNotes").value,
+        txtGalleryAnnotations: document.getElementById("txtChartGalleryNotes").value,
+        txtChartOKCancel: "OK"
     });
 }
 
@@ -402,6 +471,16 @@ function fnZoomIncrement() {
 function btnZoomIn_onclick() { return fnZoomIncrement(); }
 function btnZoomOut_onclick() { return fnZoomIncrement(); }
 function btnReset_onclick() { return true; }
+    fnShowControl("lblComparing", "COMPARING", { imgCompareLeft: "txtImageLeftData", imgCompareRight: "txtImageRightData" },
+        ["rowFaceCompare", "rowFaceCompareButtons"]);
+    if (fnShowControl("lblCharting", "CHARTING", { imgChartProbe: "txtProbeImageData", imgChartGallery: "txtGalleryImageData" },
+        ["rowChart", "rowChartButtons"])) {
+        document.getElementById("txtChartProbeNotes").value = document.getElementById("txtProbeAnnotations").value;
+        document.getElementById("txtChartGalleryNotes").value = document.getElementById("txtGalleryAnnotations").value;
+        fnChartShowEyes("Probe");
+        fnChartShowEyes("Gallery");
+    }
+});
 // Probe pages: ProbeAddMulti (the multi-file uploader), ProbeEdit (the image editor), VideoFrame
 // (the video capture control) and Enhancements (the desktop enhancement tool that reads the .dwfr
 // request). Each posts the same hidden fields, or calls the same ProbeInsert.asmx methods, as the
@@ -588,6 +667,82 @@ function fnConfirm() {
     return window.confirm("Are you sure?");
 }
 
+// The record forms (TabbedForm.aspx, shown in a frame) and the pages that host them: DataFilter,
+// DataFilterRelational, Relational, DataRelational, DataDisplayFrame (also Search and the lineup
+// criteria pages). A search form's inputs carry class tfField with data-tag (the field) and
+// data-part (Value, Value1, Value2, or Code for a list of codes); RetrieveSearchData packs them
+// into the host's txttempXMLData as the record XML PMXML reads:
+//   <Record><Field Tag=".."><Value>..</Value></Field><Field Tag=".."><Code Value=".." On="1"/>..</Field></Record>
+// A related-database link posts the host's RelationalClick with txttempRelational "<D_ID>;<key>",
+// an address link its AddressClick with txttempAddressProc.
+function tfXmlText(s) {
+    return String(s).replace(/&/g, "&amp;").replace(/</g, "&lt;").replace(/>/g, "&gt;").replace(/"/g, "&quot;");
+}
+
+function tfCollect(doc) {
+    var parts = {}, order = [], els = doc.querySelectorAll(".tfField"), i, j, el, tag, part, xml;
+    for (i = 0; i < els.length; i++) {
+        el = els[i];
+        tag = el.getAttribute("data-tag");
+        part = el.getAttribute("data-part");
+        if (!parts[tag]) { parts[tag] = ""; order.push(tag); }
+        if (part === "Code") {
+            for (j = 0; j < el.options.length; j++) {
+                parts[tag] += '<Code Value="' + tfXmlText(el.options[j].value) + '" On="' + (el.options[j].selected ? 1 : 0) + '"/>';
+            }
+        } else {
+            parts[tag] += "<" + part + ">" + tfXmlText(el.value) + "</" + part + ">";
+        }
+    }
+    xml = "<Record>";
+    for (i = 0; i < order.length; i++) xml += '<Field Tag="' + tfXmlText(order[i]) + '">' + parts[order[i]] + "</Field>";
+    return xml + "</Record>";
+}
+
+// on a host page: the criteria of the form in its frameForm into txttempXMLData
+function RetrieveSearchData() {
+    var data = document.getElementById("txttempXMLData"), frame = document.getElementById("frameForm"), doc = null;
+    if (!data) return true;
+    try { doc = frame && (frame.contentDocument || frame.contentWindow.document); } catch (e) { doc = null; }
+    if (!doc || !doc.getElementById("tabbedForm")) {
+        alert("The search form has not finished loading.");
+        return false;
+    }
+    data.value = tfCollect(doc);
+    return true;
+}
+
+function btnFind_onclick() {
+    return RetrieveSearchData();
+}
+
+// in the form's frame: post the host page's hidden link button after setting its hidden field
+function tfPostHost(field, value, target) {
+    var host = window.parent, input;
+    if (!host || host === window || typeof host.__doPostBack !== "function") return false;
+    input = host.document.getElementById(field);
+    if (!input || !host.document.getElementById(target)) return false;
+    input.value = value;
+    if (typeof host.RetrieveSearchData === "function" && !host.RetrieveSearchData()) return false;
+    host.__doPostBack(target, "");
+    return false;
+}
+
+function tfRelational(link) {
+    return tfPostHost("txttempRelational", link.getAttribute("data-database") + ";" + link.getAttribute("data-key"), "RelationalClick");
+}
+
+function tfAddress(link) {
+    return tfPostHost("txttempAddressProc", link.getAttribute("data-proc"), "AddressClick");
+}
+
+// MapForm.aspx: the map service cannot be had here; its panel shows the address the page was given
+// (MapLabel) at the zoom asked for (MapZoom).
+window.addEventListener("load", function () {
+    var canvas = document.getElementById("mapCanvas"), label = document.getElementById("MapLabel"), zoom = document.getElementById("MapZoom");
+    if (!canvas || !label) return;
+    canvas.textContent = label.value ? "Map of " + label.value + (zoom && zoom.value ? " (zoom " + zoom.value + ")" : "") : "No address to map.";
+});
 // Print, PrintList, PrintDisplay, Report: the Print button prints the preview frame only.
 function printInline() {
     var frame = document.getElementById("framePrint");
