@@ -136,10 +136,6 @@ Public Class LineupTests
         Return Client.PostBack(oFields)
     End Function
 
-    Private Shared Function Bytes(ByVal Client As SiteClient, ByVal Url As String) As Byte()
-        Return Http(Client).GetByteArrayAsync(New Uri(SiteClient.BaseUrl, Url)).Result
-    End Function
-
     ' ---------------------------------------------------------------- issue 10: lineups
 
     <Fact>
@@ -270,7 +266,7 @@ Public Class LineupTests
                 oPage = oClient.Get("LineupImages.aspx")
                 Dim sSrc As String = ImageAttribute(oPage, 1, "src")
                 Assert.StartsWith("ImageStream.aspx?O_ID=" & ImageAttribute(oPage, 1, "ManipulatedO_ID"), sSrc)
-                Assert.Equal(New Size(80, 200), ImageSize(Bytes(oClient, sSrc.Replace("View=1", "View=0"))))
+                Assert.Equal(New Size(80, 200), ImageSize(oClient.GetBytes(sSrc.Replace("View=1", "View=0"))))
             Finally
                 oClient.LogOff()
             End Try
@@ -289,7 +285,7 @@ Public Class LineupTests
                                                                  Return oTurned
                                                              End Function)
                 oPage = oClient.Get("LineupImages.aspx")
-                Assert.Equal(New Size(200, 160), ImageSize(Bytes(oClient, ImageAttribute(oPage, 1, "src").Replace("View=1", "View=0"))))
+                Assert.Equal(New Size(200, 160), ImageSize(oClient.GetBytes(ImageAttribute(oPage, 1, "src").Replace("View=1", "View=0"))))
             Finally
                 oClient.LogOff()
             End Try
@@ -332,7 +328,7 @@ Public Class LineupTests
                                   "txtLeftEyeX", "0", "txtLeftEyeY", "0", "txtRightEyeX", "0", "txtRightEyeY", "0")
                 Assert.Equal("/Lineup.aspx", oPage.Url.AbsolutePath)
                 Dim sFace As String = Regex.Match(oPage.Html, "<img[^>]*id=""imgFace""[^>]*src=""([^""]+)""").Groups(1).Value
-                Assert.Equal(New Size(80, 100), ImageSize(Bytes(oClient, sFace)))
+                Assert.Equal(New Size(80, 100), ImageSize(oClient.GetBytes(sFace)))
                 Dim oCropped As List(Of String) = Slots(Find(oClient, "<Record></Record>"))
                 Assert.NotEqual(oWhole, oCropped)
             Finally

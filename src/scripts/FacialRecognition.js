@@ -261,11 +261,6 @@ function fnLineupFind() {
     return false;
 }
 
-function btnFind_onclick() {
-    if (document.getElementById("frameReview")) return fnLineupFind();
-    return typeof RetrieveSearchData === "function" ? RetrieveSearchData() : true;
-}
-
 // the lineup's images and the search form's criteria (kept by the server for the return)
 function fnUpdateLineupImageInfo() {
     if (typeof RetrieveSearchData === "function") RetrieveSearchData();
@@ -713,6 +708,8 @@ function RetrieveSearchData() {
 }
 
 function btnFind_onclick() {
+    // the lineup workspace sends the criteria on to its review panel
+    if (document.getElementById("frameReview")) return fnLineupFind();
     return RetrieveSearchData();
 }
 
