@@ -380,6 +380,24 @@ window.addEventListener("load", function () {
 function fnOptionCategory(list) {
     Array.prototype.forEach.call(document.querySelectorAll("tr.optReview, tr.optLineup, tr.optSearch"), function (tr) {
         tr.style.display = tr.className === "opt" + list.value ? "" : "none";
+    });
+}
+
+window.addEventListener("load", function () {
+    var list = document.getElementById("lstOptionCategories");
+    if (list && document.getElementById("txtLineupRows")) fnOptionCategory(list);
+});
+
+// Zoom.aspx: the increment must be a number before the server grows or shrinks the image
+function fnZoomIncrement() {
+    var v = document.getElementById("txtIncrement").value;
+    if (isNaN(parseInt(v, 10))) { alert("The increment must be a number."); return false; }
+    return true;
+}
+function btnZoomIn_onclick() { return fnZoomIncrement(); }
+function btnZoomOut_onclick() { return fnZoomIncrement(); }
+function btnReset_onclick() { return true; }
+
 // Search.aspx: the result pager's Previous/Next image buttons post back through the hidden
 // LinkButtons PrevImage and NextImage.
 function HandlePrevClick() {
@@ -453,19 +471,6 @@ function fnChartDone(ok) {
 }
 
 window.addEventListener("load", function () {
-    var list = document.getElementById("lstOptionCategories");
-    if (list && document.getElementById("txtLineupRows")) fnOptionCategory(list);
-});
-
-// Zoom.aspx: the increment must be a number before the server grows or shrinks the image
-function fnZoomIncrement() {
-    var v = document.getElementById("txtIncrement").value;
-    if (isNaN(parseInt(v, 10))) { alert("The increment must be a number."); return false; }
-    return true;
-}
-function btnZoomIn_onclick() { return fnZoomIncrement(); }
-function btnZoomOut_onclick() { return fnZoomIncrement(); }
-function btnReset_onclick() { return true; }
     fnShowControl("lblComparing", "COMPARING", { imgCompareLeft: "txtImageLeftData", imgCompareRight: "txtImageRightData" },
         ["rowFaceCompare", "rowFaceCompareButtons"]);
     if (fnShowControl("lblCharting", "CHARTING", { imgChartProbe: "txtProbeImageData", imgChartGallery: "txtGalleryImageData" },
