@@ -29,8 +29,9 @@ Public Class LineupTests
     End Function
 
     ''' <summary>
-    ''' A browser names itself (User-Agent), and the pages offer the image editor only to a browser the
-    ''' site knows can show it; SiteClient sends no name, so the tests give it a browser's.
+    ''' A browser names itself (User-Agent); the pages offer the image editor only to a browser the site
+    ''' knows can show it, and a client without a name gets their own buttons. SiteClient sends no name,
+    ''' so the editor's tests give it a browser's.
     ''' </summary>
     Private Shared Sub AsBrowser(ByVal Client As SiteClient)
         Http(Client).DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) Gecko/20100101 Firefox/128.0")
@@ -46,7 +47,6 @@ Public Class LineupTests
     Private Shared Function LogOnWithCase(ByVal Client As SiteClient, Optional ByVal UserName As String = "ADMIN", Optional ByVal Password As String = "admin") As String
         Dim sSS_ID As String = Cell("INSERT INTO fr_sessions (""U_ID"", ""Site"", ""Description"") SELECT ""U_ID"", 'MAIN', 'lineup test' FROM users " &
                                     "WHERE ""UserName"" = ? RETURNING CAST(""SS_ID"" AS text)", UserName).ToString()
-        AsBrowser(Client)
         Client.LogOn(UserName, Password)
         Assert.Equal("/Session.aspx", Client.Get("SessionDisplay.aspx?SS_ID=" & sSS_ID).Url.AbsolutePath)
         Return sSS_ID
@@ -103,6 +103,12 @@ Public Class LineupTests
         oFields("txtLineupImagesInfo") = LineupInfo(Slots(oPage).Count, O_IDs)
         oFields("txtLineupUpdate") = "True"
         Return Client.PostBack(oFields)
+    End Function
+
+    ''' <summary>The address of the image a page shows as fullimg (Crop, Zoom).</summary>
+    Private Shared Function Shown(ByVal Page As SitePage) As String
+        Dim sTag As String = Regex.Match(Page.Html, "<img\b[^>]*\bid=""fullimg""[^>]*>").Value
+        Return WebUtility.HtmlDecode(Regex.Match(sTag, "\ssrc=""([^""]*)""").Groups(1).Value)
     End Function
 
     Private Shared Function ImageSize(ByVal Data() As Byte) As Size
@@ -251,7 +257,6 @@ Public Class LineupTests
         Dim oPage As SitePage = Client.PostBack(Fields("txtLineupImagesInfo", LineupInfo(nCount, {Face1}, True), "txtSelectedO_ID", Face1 & ",Lineup",
                                                        "btnCrop.x", "2", "btnCrop.y", "2"))
         Assert.Equal("/Crop.aspx", oPage.Url.AbsolutePath)
-        Assert.True(oPage.FormFields().ContainsKey("txtImageData"), "no image editor: " & oPage.Text("lblError") & oPage.Html)
         Return oPage
     End Function
 
@@ -259,6 +264,7 @@ Public Class LineupTests
     Public Sub CropNarrowsTheImageStreamedForTheLineupImage()
         Using oClient As New SiteClient()
             Try
+                AsBrowser(oClient)
                 LogOnWithCase(oClient)
                 CropFirstImage(oClient)
                 Dim oPage As SitePage = EditImage(oClient, Function(b) b.Clone(New Rectangle(b.Width \ 4, 0, b.Width \ 2, b.Height), b.PixelFormat))
@@ -277,15 +283,18 @@ Public Class LineupTests
     Public Sub RotationBy90SwapsWidthAndHeight()
         Using oClient As New SiteClient()
             Try
+                ' a client not known to show the image editor gets the page's own buttons
                 LogOnWithCase(oClient)
-                CropFirstImage(oClient)
-                Dim oPage As SitePage = EditImage(oClient, Function(b)
-                                                                 Dim oTurned As Bitmap = b.Clone(New Rectangle(0, 0, b.Width, b.Height), b.PixelFormat)
-                                                                 oTurned.RotateFlip(RotateFlipType.Rotate90FlipNone)
-                                                                 Return oTurned
-                                                             End Function)
-                oPage = oClient.Get("LineupImages.aspx")
-                Assert.Equal(New Size(200, 160), ImageSize(oClient.GetBytes(ImageAttribute(oPage, 1, "src").Replace("View=1", "View=0"))))
+                Dim oPage As SitePage = CropFirstImage(oClient)
+                Dim sBefore As String = Shown(oPage)
+                oPage = oClient.PostBack(Fields("btnRotate", "Rotate"))
+                Dim sAfter As String = Shown(oPage)
+                Assert.Contains("Rotation=90", sAfter)
+                Dim oSize As Size = ImageSize(oClient.GetBytes(sBefore))
+                Assert.Equal(New Size(oSize.Height, oSize.Width), ImageSize(oClient.GetBytes(sAfter)))
+                ' OK keeps the rotation with the lineup image
+                oClient.PostBack(Fields("btnOk", "OK"))
+                Assert.Equal("90", ImageAttribute(oClient.Get("LineupImages.aspx"), 1, "CropRotation"))
             Finally
                 oClient.LogOff()
             End Try
@@ -314,6 +323,7 @@ Public Class LineupTests
     Public Sub FaceCropChangesTheFaceTheSimilarSearchUses()
         Using oClient As New SiteClient()
             Try
+                AsBrowser(oClient)
                 LogOnWithCase(oClient)
                 Workspace(oClient)
                 Dim oPage As SitePage = oClient.PostBack(Fields("txtSelectedO_ID", Face3 & ",Review"), EventTarget:="InsertFace")
