@@ -28,21 +28,6 @@ Public Class LineupTests
         Return oFields
     End Function
 
-    ''' <summary>
-    ''' A browser names itself (User-Agent); the pages offer the image editor only to a browser the site
-    ''' knows can show it, and a client without a name gets their own buttons. SiteClient sends no name,
-    ''' so the editor's tests give it a browser's.
-    ''' </summary>
-    Private Shared Sub AsBrowser(ByVal Client As SiteClient)
-        Http(Client).DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) Gecko/20100101 Firefox/128.0")
-    End Sub
-
-    ''' <summary>The client's own connection (its cookie holds the site's session).</summary>
-    Private Shared Function Http(ByVal Client As SiteClient) As Net.Http.HttpClient
-        Return CType(GetType(SiteClient).GetField("m_Http", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Client),
-                     Net.Http.HttpClient)
-    End Function
-
     ''' <summary>Logs on and opens a new case of the user (lineups are kept with a case).</summary>
     Private Shared Function LogOnWithCase(ByVal Client As SiteClient, Optional ByVal UserName As String = "ADMIN", Optional ByVal Password As String = "admin") As String
         Dim sSS_ID As String = Cell("INSERT INTO fr_sessions (""U_ID"", ""Site"", ""Description"") SELECT ""U_ID"", 'MAIN', 'lineup test' FROM users " &
@@ -264,7 +249,7 @@ Public Class LineupTests
     Public Sub CropNarrowsTheImageStreamedForTheLineupImage()
         Using oClient As New SiteClient()
             Try
-                AsBrowser(oClient)
+                oClient.NameBrowser()
                 LogOnWithCase(oClient)
                 CropFirstImage(oClient)
                 Dim oPage As SitePage = EditImage(oClient, Function(b) b.Clone(New Rectangle(b.Width \ 4, 0, b.Width \ 2, b.Height), b.PixelFormat))
@@ -323,7 +308,7 @@ Public Class LineupTests
     Public Sub FaceCropChangesTheFaceTheSimilarSearchUses()
         Using oClient As New SiteClient()
             Try
-                AsBrowser(oClient)
+                oClient.NameBrowser()
                 LogOnWithCase(oClient)
                 Workspace(oClient)
                 Dim oPage As SitePage = oClient.PostBack(Fields("txtSelectedO_ID", Face3 & ",Review"), EventTarget:="InsertFace")

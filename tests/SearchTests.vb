@@ -91,7 +91,7 @@ Public Class SearchTests
     End Sub
 
     ''' <summary>The lineup's search: Review.aspx hands the criteria to SearchMessage.aspx, which runs them and returns.</summary>
-    <LineupPagesFact>
+    <Fact>
     Public Sub NoMatchShowsNoMatches()
         Using oClient As New SiteClient()
             Try
@@ -199,14 +199,5 @@ Public Class SearchTests
                 oClient.LogOff()
             End Try
         End Using
-    End Sub
-End Class
-
-''' <summary>A test through the lineup pages (Lineup.aspx, Review.aspx: issue 10); skipped while their markup is not in src/.</summary>
-Public Class LineupPagesFactAttribute
-    Inherits FactAttribute
-
-    Public Sub New()
-        If Not IO.File.Exists(IO.Path.Combine(TestData.Root(), "src", "Review.aspx")) Then Skip = "The lineup pages (Review.aspx, issue 10) are not in src/ yet."
     End Sub
 End Class

@@ -69,6 +69,14 @@ Public Class SiteClient
         Return m_Http.GetByteArrayAsync(New Uri(BaseUrl, Path)).Result
     End Function
 
+    ''' <summary>
+    ''' Names the client as a browser (User-Agent): the pages offer the image editor only to a browser
+    ''' the site knows can show it, and a client without a name gets their own buttons.
+    ''' </summary>
+    Public Sub NameBrowser()
+        m_Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) Gecko/20100101 Firefox/128.0")
+    End Sub
+
     Private Function Send(ByVal Method As HttpMethod, ByVal Url As Uri, ByVal Content As HttpContent, ByVal Follow As Boolean) As SitePage
         Dim oRedirects As New List(Of Uri)
         Do
