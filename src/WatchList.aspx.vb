@@ -299,7 +299,7 @@ Public Class WatchList
         If (lError <> 0) Then
             SetErrorMessage(m_LastError)
         Else
-            SetErrorMessage("Probe was saved to the WatchList database.")
+            SetErrorMessage("Probe was saved to the WatchList database.", False)
         End If
     End Sub
 End Class
