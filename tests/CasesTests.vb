@@ -13,14 +13,6 @@ Public Class CasesTests
     Private Const SeededProbe2 As String = "00000000-0000-0000-0042-000000000002"
     Private Const DeletionCase As String = "00000000-0000-0000-0040-000000000002"
 
-    Private Shared Function Fields(ByVal ParamArray NamesAndValues() As String) As Dictionary(Of String, String)
-        Dim oFields As New Dictionary(Of String, String)
-        For i As Integer = 0 To NamesAndValues.Length - 2 Step 2
-            oFields(NamesAndValues(i)) = NamesAndValues(i + 1)
-        Next
-        Return oFields
-    End Function
-
     Private Shared Function NewDescription() As String
         Return "Case " & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function

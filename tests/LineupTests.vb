@@ -20,14 +20,6 @@ Public Class LineupTests
 
     ' ---------------------------------------------------------------- helpers
 
-    Private Shared Function Fields(ByVal ParamArray NamesAndValues() As String) As Dictionary(Of String, String)
-        Dim oFields As New Dictionary(Of String, String)
-        For i As Integer = 0 To NamesAndValues.Length - 2 Step 2
-            oFields(NamesAndValues(i)) = NamesAndValues(i + 1)
-        Next
-        Return oFields
-    End Function
-
     ''' <summary>Logs on and opens a new case of the user (lineups are kept with a case).</summary>
     Private Shared Function LogOnWithCase(ByVal Client As SiteClient, Optional ByVal UserName As String = "ADMIN", Optional ByVal Password As String = "admin") As String
         Dim sSS_ID As String = Cell("INSERT INTO fr_sessions (""U_ID"", ""Site"", ""Description"") SELECT ""U_ID"", 'MAIN', 'lineup test' FROM users " &

@@ -1,4 +1,3 @@
-Imports System.Data.Odbc
 Imports System.IO
 Imports System.Net
 Imports System.Text.RegularExpressions
@@ -25,15 +24,6 @@ Public Class PrintTests
         Dim oTable As New T()
         oTable.DSN = "Mugshot" : oTable.DBUserName = "PELLETO" : oTable.DBPassword = "<DB_PASSWORD>" : oTable.Site = "MAIN" : oTable.UserName = "ADMIN"
         Return oTable
-    End Function
-
-    ''' <summary>The first cell of a query on the site's database.</summary>
-    Private Shared Function Scalar(ByVal Sql As String) As Object
-        Dim oTable As Global.DB.PMTable = Db(Of Global.DB.PMTable)()
-        Using oConn As New OdbcConnection("DSN=" & oTable.DSN & ";UID=" & oTable.DBUserName & ";PWD=" & oTable.DBPassword)
-            oConn.Open()
-            Return New OdbcCommand(Sql, oConn).ExecuteScalar()
-        End Using
     End Function
 
     ''' <summary>The image of an object as the preview embeds it.</summary>
@@ -226,12 +216,12 @@ Public Class PrintTests
             Try
                 OpenPrint(oClient, "PrintReturnPage=SideBySideRow&PrintType=ComparisonPrint&O_ID1=" & SeedObject(2) & "&O_ID2=" & SeedObject(3) & "&SS_ID=S1&FP_ID=F1&DF_ID=D1&ResultType=1")
                 Preview(oClient)
-                Dim nReportId As Integer = CInt(Scalar("SELECT ""ReportId"" FROM print_activity ORDER BY ""PrintId"" DESC LIMIT 1"))
-                Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM report_blobs WHERE ""ReportId"" = " & nReportId)))
+                Dim nReportId As Integer = CInt(Cell("SELECT ""ReportId"" FROM print_activity ORDER BY ""PrintId"" DESC LIMIT 1"))
+                Assert.Equal(2, CInt(Cell("SELECT COUNT(*) FROM report_blobs WHERE ""ReportId"" = " & nReportId)))
 
                 Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnClose", "Close"}}, Follow:=False)
                 Assert.Equal("/SideBySideRow.aspx?SS_ID=S1&FP_ID=F1&DF_ID=D1&ResultType=1", oPage.Location.PathAndQuery)
-                Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM report_blobs WHERE ""ReportId"" = " & nReportId)))
+                Assert.Equal(0, CInt(Cell("SELECT COUNT(*) FROM report_blobs WHERE ""ReportId"" = " & nReportId)))
                 Assert.Contains("Error retrieving Session Information", oClient.Get("Report.aspx").Html)
             Finally
                 oClient.LogOff()

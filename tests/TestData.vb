@@ -32,4 +32,12 @@ Public Module TestData
         End Using
     End Function
 
+    ''' <summary>Form fields to post: name, value, name, value ...</summary>
+    Public Function Fields(ByVal ParamArray NamesAndValues() As String) As Dictionary(Of String, String)
+        Dim oFields As New Dictionary(Of String, String)
+        For i As Integer = 0 To NamesAndValues.Length - 2 Step 2
+            oFields(NamesAndValues(i)) = NamesAndValues(i + 1)
+        Next
+        Return oFields
+    End Function
 End Module
