@@ -166,13 +166,13 @@ Public Class Chart : Inherits clsBasePage
             m_LastError = "Please refresh the page."
             Exit Function
         End If
-        ThisProbe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then ThisProbe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else ThisProbe = Session.Probes.ItemBySelected
         If ThisProbe Is Nothing Then
             m_LastError = "Please select a probe."
             Exit Function
         End If
 
-        ' Get the image for the selected probe
+        ' Get the image for the probe
         ThisFileName = "images/" + ThisProbe.O_ID + ".0" + ".JPG"
         ThisFilePath = Server.MapPath(ThisFileName)
         ReturnCode = ReadFile(ThisFilePath, ImageData, ImageLength, m_LastError)
@@ -256,7 +256,7 @@ ErrorHandler:
             m_LastError = "Please refresh the page."
             Exit Function
         End If
-        ThisProbe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then ThisProbe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else ThisProbe = Session.Probes.ItemBySelected
         If ThisProbe Is Nothing Then
             m_LastError = "Please select a probe."
             Exit Function
@@ -382,7 +382,7 @@ ErrorHandler:
             m_LastError = "Please refresh the page."
             Exit Function
         End If
-        ThisProbe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then ThisProbe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else ThisProbe = Session.Probes.ItemBySelected
         If ThisProbe Is Nothing Then
             m_LastError = "Please select a probe."
             Exit Function
@@ -460,7 +460,7 @@ ErrorHandler:
             ChartForEdge = 0
             Exit Function
         End If
-        ThisProbe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then ThisProbe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else ThisProbe = Session.Probes.ItemBySelected
         If ThisProbe Is Nothing Then
             ChartForEdge = 0
             Exit Function

@@ -96,7 +96,7 @@ Public Class Compare
             ' the ERROR branch above.
             txtFaceCompareOKCancel.Value = "ERROR"
 
-            ' Left is the selected probe's image, right is the candidate named by O_ID.
+            ' Left is the probe's image, right is the candidate named by O_ID.
             iReturn = RetrieveBinaryImageData(SS_ID, FP_ID, DF_ID, O_ID, BinaryImageRightData, BinaryImageLeftData)
             If iReturn <> 0 Then
                 DisplayError(m_LastError)
@@ -160,7 +160,7 @@ Public Class Compare
             Return 1
         End If
 
-        Probe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then Probe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else Probe = Session.Probes.ItemBySelected
 
         If Probe Is Nothing Then
             m_LastError = "Please select a probe."
@@ -262,7 +262,7 @@ ErrHandler:
             Return 0
         End If
 
-        Probe = Session.Probes.ItemBySelected
+        If Len(FP_ID) > 0 Then Probe = Session.Probes.ItemByFP_ID("{" & FP_ID & "}") Else Probe = Session.Probes.ItemBySelected
 
         If Probe Is Nothing Then
             Return 0

@@ -95,7 +95,7 @@ Partial Public Class SideBySideOne
             Exit Sub
         End If
 
-        thisProbe = thisSession.Probes.ItemBySelected()
+        If Len(Me.txtFP_ID.Value) > 0 Then thisProbe = thisSession.Probes.ItemByFP_ID("{" & Me.txtFP_ID.Value & "}") Else thisProbe = thisSession.Probes.ItemBySelected()
         If thisProbe Is Nothing Then
             Me.ProbeImage.ImageUrl = m_BlackImage
             Exit Sub

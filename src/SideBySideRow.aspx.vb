@@ -1,6 +1,6 @@
 Imports System.Web.UI
 ''' <summary>
-''' Shows the selected probe beside one search result at a time. The ids in the hidden fields choose
+''' Shows the probe beside one search result at a time. The ids in the hidden fields choose
 ''' which result list is used.
 ''' </summary>
 Public Class SideBySideRow
@@ -252,10 +252,9 @@ ProcError:
         If m_ProbeList.Count <= 0 Then
             ProbeImage.ImageUrl = m_BlackImage
         Else
-            ' This shows the probe marked as selected in the session, not the FP_ID from the
-            ' query. The local m_Probe hides the field, so nothing here changes what GetResultList
+            ' The local m_Probe hides the field, so nothing here changes what GetResultList
             ' found.
-            m_Probe = m_Session.Probes.ItemBySelected()
+            If Len(txtFP_ID.Value) > 0 Then m_Probe = m_Session.Probes.ItemByFP_ID("{" & txtFP_ID.Value & "}") Else m_Probe = m_Session.Probes.ItemBySelected()
             Dim O_ID As String
             O_ID = m_Probe.O_ID
             oImageDisplay = New clsImageDisplay

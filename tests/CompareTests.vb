@@ -5,13 +5,16 @@ Imports System.Text.RegularExpressions
 ''' Issue 7's jobs through the running site: a result beside its probe (one result, the row of a
 ''' probe's results, the combined results), the face compare, the chart and the linked images. The
 ''' case is the seeded "Comparison case" of ADMIN (db/parts/compare.seed.sql): a copy of SMITH JOHN's
-''' face as probe, its results SMITH JOHN, HALL PETER, JONES MARY.
+''' face as probe, its results SMITH JOHN, HALL PETER, JONES MARY; a second probe, a copy of HALL PETER's
+''' face, with HALL PETER as its result.
 ''' </summary>
 Public Class CompareTests
 
     Private Const CaseId As String = "00000000-0000-0000-0070-000000000001"
     Private Const ProbeId As String = "00000000-0000-0000-0072-000000000001"
     Private Const ProbeImage As String = "00000000-0000-0000-0071-000000000001"
+    Private Const Probe2Id As String = "00000000-0000-0000-0072-000000000002"
+    Private Const Probe2Image As String = "00000000-0000-0000-0071-000000000002"
     Private Const FaceJohn As String = "00000000-0000-0000-0006-000000000001"
     Private Const FacePeter As String = "00000000-0000-0000-0006-000000000701"
     Private Const FacePeter2 As String = "00000000-0000-0000-0006-000000000702"
@@ -81,18 +84,22 @@ Public Class CompareTests
     End Sub
 
     <Fact>
-    Public Sub CompareOkReturnsToTheCaseAndErrorGoesOnToSideBySide()
+    Public Sub CompareOfTheSecondProbeShowsItOkReturnsToTheCaseAndErrorGoesOnToSideBySide()
         Using oClient As New SiteClient()
             Try
                 OpenCase(oClient)
-                ' the compare shows the cached images of the probe and the result
-                oClient.Get(RowUrl)
-                Dim sUrl As String = "Compare.aspx?SS_ID=" & CaseId & "&FP_ID=" & ProbeId & "&DF_ID=&O_ID=" & FaceJohn & "&ResultType=1"
-                Dim oPage As SitePage = oClient.Get(sUrl)
+                ' the second probe is not the selected one; its row caches its image and the result's
+                Dim oPage As SitePage = oClient.Get("SideBySideRow.aspx?SS_ID=" & CaseId & "&DF_ID=&FP_ID=" & Probe2Id & "&ResultType=1")
+                Assert.Contains(Probe2Image, ImageSource(oPage, "ProbeImage"))
+                oPage = oClient.Get("Results.aspx?SS_ID=" & CaseId & "&FP_ID=" & Probe2Id & "&DF_ID=&ResultType=1")
+                Dim sUrl As String = WebUtility.HtmlDecode(Regex.Match(oPage.Html, "id=""cellCompare1""[^>]*>\s*<a\b[^>]*href=""([^""]*)""").Groups(1).Value)
+                Assert.StartsWith("Compare.aspx?SS_ID=" & CaseId & "&FP_ID=" & Probe2Id & "&", sUrl)
+                oPage = oClient.Get(sUrl)
                 Dim oFields As Dictionary(Of String, String) = oPage.FormFields()
                 Assert.Equal("COMPARING", oFields("lblComparing"))
                 Assert.StartsWith("FFD8", oFields("txtImageLeftData"))
-                Assert.StartsWith("FFD8", oFields("txtImageRightData"))
+                ' the second probe is a copy of its first result's picture
+                Assert.Equal(oFields("txtImageRightData"), oFields("txtImageLeftData"))
 
                 oPage = oClient.PostBack(New Dictionary(Of String, String) From {{"txtFaceCompareOKCancel", "OK"}}, Follow:=False)
                 Assert.Equal("/Session.aspx", oPage.Location.AbsolutePath)
@@ -101,8 +108,8 @@ Public Class CompareTests
                 oPage = oClient.PostBack(New Dictionary(Of String, String) From {{"txtFaceCompareOKCancel", "ERROR"}, {"txtRedirect", "REDIRECT"}}, Follow:=False)
                 Assert.Equal("/SideBySideOne.aspx", oPage.Location.AbsolutePath)
                 oPage = oClient.Get(oPage.Location.PathAndQuery)
-                Assert.Contains(FaceJohn, ImageSource(oPage, "ResultImage"))
-                Assert.Contains(ProbeImage, ImageSource(oPage, "ProbeImage"))
+                Assert.Contains(FacePeter, ImageSource(oPage, "ResultImage"))
+                Assert.Contains(Probe2Image, ImageSource(oPage, "ProbeImage"))
             Finally
                 oClient.LogOff()
             End Try

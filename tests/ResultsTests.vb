@@ -259,8 +259,9 @@ Public Class ResultsTests
         Using oClient As New SiteClient()
             Try
                 LogOn(oClient)
-                OpenCase(oClient, CaseRobert)
-                Dim sUrl As String = "WatchList.aspx?SS_ID=" & CaseRobert & "&FP_ID=" & ProbeRobert
+                ' the case page offers the probe to the watch list
+                Dim sUrl As String = WebUtility.HtmlDecode(Regex.Match(OpenCase(oClient, CaseRobert).Html, "href=""(WatchList.aspx[^""]*)"">Add to WatchList<").Groups(1).Value)
+                Assert.Equal("WatchList.aspx?SS_ID=" & CaseRobert & "&FP_ID=" & ProbeRobert, sUrl)
                 Dim oPage As SitePage = oClient.Get(sUrl)
                 Assert.Equal("Administrator", oPage.FormFields()("txtLastName"))
 
