@@ -70,6 +70,13 @@ Public Class Global_asax
         If Response.IsRequestBeingRedirected Then Server.ClearError()
     End Sub
 
+    Sub Application_EndRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Under Mono, the callers' error handlers also run after an error handler has handed its
+        ' text (Context.Items "Error") to ErrorDisplay.aspx by Server.Transfer, and their failure
+        ' would replace that page with an error page; the transferred page stands, as under IIS.
+        If Context.Items("Error") IsNot Nothing Then Server.ClearError()
+    End Sub
+
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim lRetVal As Integer

@@ -413,7 +413,7 @@ Partial Class LineupImages
         Return 0
 ErrorHandler:
         Context.Items.Add("Error", "Error setting user rights:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return DisableButtons
 
     End Function
@@ -487,7 +487,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error filling hidden fiedls for search mode info:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return Fill_Hidden_Values
     End Function
 
@@ -544,7 +544,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error calculating pages:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return DisplayStatus
 
     End Function
@@ -663,7 +663,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error retrieving Image Page:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return GetImagePage
     End Function
 
@@ -746,7 +746,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error displaying Lineup images:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return DisplayImages
 
     End Function
@@ -1064,7 +1064,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error displaying page:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return DisplayPage
 
     End Function
@@ -1227,7 +1227,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Sets LastPage from the image count and the grid size. Returns 0, or redirects to the error
+    ''' Sets LastPage from the image count and the grid size. Returns 0, or transfers to the error
     ''' page.
     ''' </summary>
     Private Function Calculate_LineupLastPage(ByRef PanelInfo As clsLineupPanelInfo) As Integer
@@ -1274,7 +1274,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error calculating lineup last page:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return 1
     End Function
 
@@ -1370,7 +1370,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error deleting lineup:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return Delete_Lineup
     End Function
 
@@ -1485,7 +1485,7 @@ ErrorHandler:
 
 ErrorHandler:
         Context.Items.Add("Error", "Error storing Manipulated O_IDs:  " & Err.Number & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         Return StoreManipulatedOIDs
     End Function
 
@@ -1549,7 +1549,7 @@ ErrorHandler:
     Private Sub Page_Error(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Error
         'Display error if one has not been handled yet
         Context.Items.Add("Error", "Error on Page: " & Server.GetLastError.ToString)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
     End Sub
 
     Private Sub btnOKError_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOKError.Click

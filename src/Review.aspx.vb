@@ -359,7 +359,7 @@ Partial Public Class Review
 
 DisableButtons_Err:
         Me.Context.Items.Add("Error", "Error setting user rights: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         DisableButtons = RV
         Exit Function
@@ -438,7 +438,7 @@ DisableButtons_Err:
 
 DisplayImages_Err:
         Me.Context.Items.Add("Error", "Error displaying review images." & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         DisplayImages = RV
         Exit Function
@@ -506,7 +506,7 @@ DisplayImages_Err:
         '********************************************************************
 Fill_Hidden_Values_Err:
         Me.Context.Items.Add("Error", "Error filling hidden fiedls for mode info: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         Fill_Hidden_Values = RV
     End Function
@@ -773,7 +773,7 @@ Fill_Hidden_Values_Err:
 
 GetImagePage_Err:
         Me.Context.Items.Add("Error", "Error retrieving Image Page: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
 
         GetImagePage = RV
         '********************************************************************
@@ -927,7 +927,7 @@ GetImagePage_Err:
         Exit Function
 DisplayStatus_Err:
         Me.Context.Items.Add("Error", "Error calculating pages: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         DisplayStatus = RV
     End Function
@@ -1262,7 +1262,7 @@ DisplayStatus_Err:
         Exit Function
 Retrieve_AssociatedImages_Err:
         Me.Context.Items.Add("Error", "Error retrieving associated images: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         Retrieve_AssociatedImages = RV
     End Function
@@ -1400,7 +1400,7 @@ Retrieve_AssociatedImages_Err:
         Exit Function
 Retrieve_OtherImages_Err:
         Me.Context.Items.Add("Error", "Error retrieving other images: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         Retrieve_OtherImages = RV
     End Function
@@ -1443,7 +1443,7 @@ Retrieve_OtherImages_Err:
         Exit Function
 Retrieve_OriginalResults_Err:
         Me.Context.Items.Add("Error", "Error retrieving original results: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         Retrieve_OriginalResults = RV
     End Function
@@ -1510,7 +1510,7 @@ Retrieve_OriginalResults_Err:
 
 Set_Selected_Status_Err:
         Me.Context.Items.Add("Error", "Error setting selected status: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         Set_Selected_Status = RV
     End Function
@@ -1570,7 +1570,7 @@ Set_Selected_Status_Err:
         Exit Function
 DisplayPage_Err:
         Me.Context.Items.Add("Error", "Error displaying page: " & " " & CStr(Err.Number) & " " & Err.Description)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
         '********************************************************************
         DisplayPage = RV
     End Function
@@ -1633,7 +1633,7 @@ DisplayPage_Err:
     ''' </summary>
     Private Sub Page_Error(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Error
         Me.Context.Items.Add("Error", "Error on Page: " & Server.GetLastError.ToString)
-        Response.Redirect("ErrorDisplay.aspx", True)
+        Server.Transfer("ErrorDisplay.aspx")
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnSave.Click

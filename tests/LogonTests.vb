@@ -86,6 +86,20 @@ Public Class LogonTests
     End Sub
 
     <Fact>
+    Public Sub ErrorOnReviewShowsItsTextOnTheErrorPage()
+        Using oClient As New SiteClient()
+            oClient.LogOn("ADMIN", "admin")
+            oClient.Get("Lineup.aspx?Mode=0")
+            oClient.Get("Review.aspx")
+            ' a page number past any whole number fails in the review panel's Goto
+            Dim oPage As SitePage = oClient.PostBack(Fields("txtGotoPage", "99999999999999999999", "btnGoto", "Goto"))
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("An error occurred", oPage.Html)
+            Assert.StartsWith("Error on Page: System.OverflowException", oPage.Text("lblError"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LogonPastTheLicenceLimitIsRefused()
         Dim nLimit As Integer = LicenceLimit()
         Assert.True(nLimit > 0, "LicenseFR must be a positive limit")
