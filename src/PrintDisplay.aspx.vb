@@ -136,15 +136,6 @@ Partial Public Class PrintDisplay
                 Exit Function
             End If
             m_ReportData.ActivityPrintId = PrintId
-            lRetVal = oDB.PrintActivityInsert(m_ReportData.ReportId, _
-                                              m_ReportData.PrintRec.Description, _
-                                              PrintDescription, "", _
-                                              PrintId)
-            If lRetVal <> 0 Then
-                m_LastError = oDB.LastError
-                Exit Function
-            End If
-            m_ReportData.ActivityPrintId = PrintId
             SetReportData = 0
             Exit Function
         End If

@@ -168,6 +168,22 @@ Public Class PrintTests
     End Sub
 
     <Fact>
+    Public Sub CasePrintIsLoggedOnce()
+        Dim nId As Integer
+        Dim sSS_ID As String = MakeCase("Print log case", nId, New KeyValuePair(Of Integer, String)(1, "camera at the door"))
+        Dim nBefore As Long = CLng(Cell("SELECT count(*) FROM print_activity"))
+        Using oClient As New SiteClient()
+            Try
+                OpenPrint(oClient, "PrintReturnPage=Session&PrintType=FRSession&SS_ID=" & sSS_ID)
+                Preview(oClient)
+                Assert.Equal(nBefore + 1, CLng(Cell("SELECT count(*) FROM print_activity")))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListOffersBothLayoutsOfAType()
         Using oClient As New SiteClient()
             Try
