@@ -76,7 +76,7 @@ Partial Public Class DataDisplayFrame
 
         'just take the first one
         If myRet <> 0 Then Exit Sub
-        If nCount <= 0 Then Exit Sub
+        If nCount <= 0 Then Response.Redirect("DataImage.aspx?R_ID=" & Server.UrlEncode(myDBLevel.Top_R_ID) & "&D_ID=" & Server.UrlEncode(myDBLevel.Top_D_ID), True)
         Dim myIndex As Integer
         myIndex = FindIndex(vServiceKeys, "Address")       'WARNING HARDCODED
         If myIndex <= 0 Then Exit Sub

@@ -13,6 +13,7 @@ Public Class RecordsTests
     Private Const Mugshots As String = "00000000-0000-0000-0002-000000000001"
     Private Const Arrests As String = "{00000000-0000-0000-0002-000000000002}"
     Private Const SmithJohn As String = "00000000-0000-0000-0005-000000000001"
+    Private Const SmithRobert As String = "00000000-0000-0000-0005-000000000003"
     Private Const SmithJohnFront As String = "00000000-0000-0000-0006-000000000001"
     Private Const FilterCase As String = "00000000-0000-0000-0080-000000000001"
 
@@ -187,6 +188,26 @@ Public Class RecordsTests
                 Dim oBack As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnClose", "Close"}})
                 Assert.Equal("/DataImage.aspx", oBack.Url.AbsolutePath)
                 Assert.Contains("R_ID=" & SmithJohn, oBack.Url.Query)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MapOfARecordWithoutAnAddressKeepsTheRecordPage()
+        Using oClient As New SiteClient()
+            Try
+                oClient.LogOn("ADMIN", "admin")
+                oClient.Get("DataImage.aspx?R_ID=" & SmithRobert & "&D_ID=" & Mugshots)
+                OpenFrame(oClient, "data1")
+                ' the frame's form posts to the whole window
+                Dim oPage As SitePage = oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txttempAddressProc", "address_of_record"}}, EventTarget:="AddressClick")
+                Assert.Equal("/DataImage.aspx", oPage.Url.AbsolutePath)
+                Assert.Contains("R_ID=" & SmithRobert, oPage.Url.Query)
+                Assert.Contains("id=""image1""", oPage.Html)
+                Assert.Contains("id=""data1""", oPage.Html)
             Finally
                 oClient.LogOff()
             End Try
