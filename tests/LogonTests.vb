@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net
+Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
 ' The licence is shared by every session of the site: the tests run one at a time.
@@ -82,6 +83,24 @@ Public Class LogonTests
             Assert.Equal(HttpStatusCode.OK, oPage.Status)
             ' shown as text, not as markup
             Assert.Equal("No <b>records</b> found.", oPage.Text("lblError"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ErrorOnReviewShowsItsTextOnTheErrorPage()
+        Using oClient As New SiteClient()
+            oClient.LogOn("ADMIN", "admin")
+            oClient.Get("Lineup.aspx?Mode=0")
+            oClient.Get("Review.aspx")
+            ' the review panel offers Goto once a search has found images (the search waits on SearchMessage.aspx)
+            Dim oWait As SitePage = oClient.PostBack(Fields("txttempXMLData", "<Record></Record>", "txttempImageCategory", "FaceFront", "txttempCustomSearch", ""))
+            oClient.Get(WebUtility.HtmlDecode(Regex.Match(oWait.Html, "url=(SearchMessage\.aspx[^""]*)""").Groups(1).Value))
+            Assert.Contains("name=""txtGotoPage""", oClient.Page.Html)
+            ' a page number past any whole number fails in the review panel's Goto
+            Dim oPage As SitePage = oClient.PostBack(Fields("txtGotoPage", "99999999999999999999", "btnGoto", "Goto"))
+            Assert.Equal(HttpStatusCode.OK, oPage.Status)
+            Assert.Contains("An error occurred", oPage.Html)
+            Assert.StartsWith("Error on Page: System.OverflowException", oPage.Text("lblError"))
         End Using
     End Sub
 
