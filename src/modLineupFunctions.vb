@@ -251,6 +251,7 @@ Module modLineupFunctions
                     Else
                         ' Empty slots and images marked "Delete" show the blank image.
                         ImageSource = "./graphics/black_blank.jpg"
+                        Image = New clsLineupImage
                     End If
 
                     ' String attributes are HTML attribute encoded. The numeric crop values are

@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issues 10 and 11 through the running site: the lineup workspace (Lineup.aspx with its frames
+''' Issues 10, 11 and 16 through the running site: the lineup workspace (Lineup.aspx with its frames
 ''' Review.aspx and LineupImages.aspx), the lineup list, creating a lineup from a result, inserting
 ''' an uploaded face, the options, and editing lineup images (crop, face crop, zoom). A browser
 ''' loads the workspace's frames; the tests do the same, and post what the page's script posts.
@@ -334,7 +334,9 @@ Public Class LineupTests
                 Workspace(oClient)
                 Dim oPage As SitePage = FillLineup(oClient, {Face1, Face3, "{00000000-0000-0000-0006-000000000005}"}, Fields("btnSave.x", "1", "btnSave.y", "1"))
                 Dim sOC_ID As String = oPage.FormFields()("txtOC_IDVal").Trim("{"c, "}"c)
-                FillLineup(oClient, {Face1, "", "{00000000-0000-0000-0006-000000000005}"}, Fields("btnSave.x", "1", "btnSave.y", "1"))
+                ' Rem posts the slot empty; Save then posts the images the page shows
+                FillLineup(oClient, {Face1, "", "{00000000-0000-0000-0006-000000000005}"})
+                FillLineup(oClient, Slots(oClient.Get("LineupImages.aspx")), Fields("btnSave.x", "1", "btnSave.y", "1"))
                 Assert.Equal("1,3", CStr(Cell("SELECT string_agg(CAST(""Position"" AS text), ',' ORDER BY ""Position"") FROM object_collection_instances " &
                                                "WHERE ""OC_ID"" = CAST(? AS uuid)", sOC_ID)))
             Finally
