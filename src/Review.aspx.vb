@@ -341,8 +341,7 @@ Partial Public Class Review
             Return RV
         End If
 
-        ' The face cells are hidden for every user.
-        Me.tdFace.Visible = False
+        Me.tdFace.Visible = UserRights.FacialRecognition Or UserRights.LoadFacialRecognitionImage
         If UserRights.WitnessEnhanced = True Then
             Me.btnSave.Visible = False
         Else

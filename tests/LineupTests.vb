@@ -324,6 +324,29 @@ Public Class LineupTests
         End Using
     End Sub
 
+    ' ---------------------------------------------------------------- issue 16: the face, saved lineups
+
+    <Fact>
+    Public Sub UseAsFaceOnAReviewImageShowsItWithEditFace()
+        Using oClient As New SiteClient()
+            Try
+                oClient.NameBrowser()
+                LogOnWithCase(oClient)
+                Workspace(oClient)
+                Dim oReview As SitePage = Find(oClient, Men)
+                Assert.Contains("data-action=""Face""", oReview.Html)
+                Dim sO_ID As String = ImageAttribute(oReview, 1, "O_ID")
+                oClient.Get("Lineup.aspx?Mode=0")
+                Dim oPage As SitePage = oClient.PostBack(Fields("txtSelectedO_ID", sO_ID & ",Review"), EventTarget:="InsertFace")
+                Dim sFace As String = Regex.Match(oPage.Html, "<img[^>]*id=""imgFace""[^>]*src=""([^""]+)""").Groups(1).Value
+                Assert.Equal(CType(Cell("SELECT ""Data"" FROM objects WHERE ""O_ID"" = CAST(? AS uuid)", sO_ID.Trim("{"c, "}"c)), Byte()), oClient.GetBytes(sFace))
+                Assert.Equal("/FaceCrop.aspx", oClient.PostBack(Fields("btnEditFace", "Edit Face")).Url.AbsolutePath)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
     ' ---------------------------------------------------------------- rules the jobs rest on
 
     <Fact>

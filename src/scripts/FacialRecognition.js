@@ -46,7 +46,7 @@ var LN = (function () {
     var ACTION_BUTTON = { DataandImages: "btnDataImages", Data: "btnDataOnly", Zoom: "btnZoom", Other: "btnOtherViews",
         Linked: "btnLinkedImages", Similar: "btnSimilarImages", InsertRandom: "btnInsertRandom", InsertPosition: "btnInsertPosition",
         InsertCandRandom: "btnInsertCandidate", InsertCandSimilar: "btnInsertCandidateSimilar", Print: "btnPrint",
-        Crop: "btnCrop", Remove: "btnRemoveImage", Mark: "btnMarkCandidate" };
+        Crop: "btnCrop", Remove: "btnRemoveImage", Mark: "btnMarkCandidate", Face: "InsertFace" };
     function top() { return window.parent && window.parent.document.getElementById("frameLineup") ? window.parent : window; }
     function el(doc, id) { return doc && doc.getElementById(id); }
     function val(doc, id) { var e = el(doc, id); return e ? e.value : ""; }
@@ -136,7 +136,7 @@ var LN = (function () {
         if (!ACTION_BUTTON[code]) return;
         if (flag && flag.value === "0") { alert(msg(10)); return; }
         b = el(t, ACTION_BUTTON[code]);
-        if (b) b.click();
+        if (b) { keep(); b.click(); }
     }
     return { top: top, el: el, val: val, msg: msg, frame: frame, panel: panel, images: images, id: id, info: info, keep: keep,
              postLineup: postLineup, selection: selection, need: need, copy: copy, insert: insert, stop: stop, action: action,
@@ -192,7 +192,20 @@ function fnHandleDrop() {
 
 window.addEventListener("load", function () {
     if (!document.body || !LN.panel(document)) return;
-    document.addEventListener("contextmenu", function (e) { if (e.target.classList && e.target.classList.contains("dwpImage")) e.preventDefault(); });
+    // a right click on an image opens the panel's menu (the short one for an image without a
+    // record); a click on an item runs its action
+    document.addEventListener("contextmenu", function (e) {
+        var img = e.target, menu;
+        if (!img.classList || !img.classList.contains("dwpImage")) return;
+        e.preventDefault();
+        menu = LN.id(img) && document.querySelector(img.getAttribute("O_ID") ? ".contextMenu" : ".contextMenuNoRecord");
+        if (menu) { menu.style.left = e.pageX + "px"; menu.style.top = e.pageY + "px"; menu.classList.remove("hidden"); }
+    });
+    document.addEventListener("click", function (e) {
+        var item = e.target.closest("[data-action]");
+        Array.prototype.forEach.call(document.querySelectorAll(".contextMenu, .contextMenuNoRecord"), function (m) { m.classList.add("hidden"); });
+        if (item) LN.action(document, item.getAttribute("data-action"));
+    });
     document.addEventListener("dblclick", function (e) {
         if (e.target.classList && e.target.classList.contains("dwpImage") && LN.id(e.target)) LN.action(document, LN.val(document, "txtLeftClickVal"));
     });
