@@ -112,7 +112,7 @@
             <tr>
                 <td class="lineupForm">
                     <div id="imgcontainer" runat="server" class="faceContainer">
-                        <asp:Image ID="imgFace" runat="server" CssClass="imgFace" AlternateText="Face" />
+                        <asp:Image ID="imgFace" runat="server" CssClass="imgFace" AlternateText="Face" onclick="fnShowFace();" />
                     </div>
                     <asp:Button ID="btnHideFace" runat="server" Text="Hide Face" CssClass="button" />
                     <div id="faceeditcontainer" runat="server" class="faceEdit">

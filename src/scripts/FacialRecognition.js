@@ -211,6 +211,11 @@ window.addEventListener("load", function () {
     });
 });
 
+// Lineup.aspx: the loaded face (imgFace) in a window of its own
+function fnShowFace() {
+    window.open("ImagePopup.aspx", "ImagePopup", "width=400,height=500,resizable=yes");
+}
+
 // Review and LineupImages: full view of a panel, add all review images, the lineup frame's buttons
 function fnToggleFullView(panelName) {
     var t = LN.top();
