@@ -372,9 +372,9 @@ ProcError:
                 'no, this is a new lineup
                 'fill out the panel record
                 LineupPanelInfo.OC_ID = datagridLineupList.SelectedItem.Cells(1).Text.ToString
-                LineupPanelInfo.Identifier = datagridLineupList.SelectedItem.Cells(2).Text.ToString
-                LineupPanelInfo.Description = datagridLineupList.SelectedItem.Cells(3).Text.ToString
-                LineupPanelInfo.Narrative = datagridLineupList.SelectedItem.Cells(4).Text.ToString
+                LineupPanelInfo.Identifier = Server.HtmlDecode(datagridLineupList.SelectedItem.Cells(2).Text).Trim()
+                LineupPanelInfo.Description = Server.HtmlDecode(datagridLineupList.SelectedItem.Cells(3).Text).Trim()
+                LineupPanelInfo.Narrative = Server.HtmlDecode(datagridLineupList.SelectedItem.Cells(4).Text).Trim()
                 LineupPanelInfo.TableDef.Panel = "Lineup"
                 Rows = datagridLineupList.SelectedItem.Cells(5).Text.ToString
                 Cols = datagridLineupList.SelectedItem.Cells(6).Text.ToString

@@ -347,6 +347,27 @@ Public Class LineupTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LineupSavedWithoutANarrativeOpensAndSavesWithAnEmptyOne()
+        Using oClient As New SiteClient()
+            Try
+                LogOnWithCase(oClient)
+                Workspace(oClient)
+                Dim sOC_ID As String = FillLineup(oClient, {Face1}, Fields("btnSave.x", "1", "btnSave.y", "1")).FormFields()("txtOC_IDVal").Trim("{"c, "}"c)
+                oClient.Get("LineupList.aspx")
+                oClient.PostBack(Fields("btnOK", "Open"))
+                oClient.Get("LineupImages.aspx")
+                Dim oPage As SitePage = oClient.PostBack(Fields("btnNarrative.x", "1", "btnNarrative.y", "1"))
+                Assert.Equal("", oPage.FormFields()("txtNarrative"))
+                oClient.PostBack(Fields("btnOK", "OK"))
+                oClient.PostBack(Fields("btnSave.x", "1", "btnSave.y", "1"))
+                Assert.Equal("", CStr(Cell("SELECT ""Narrative"" FROM object_collections WHERE ""OC_ID"" = CAST(? AS uuid)", sOC_ID)))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
     ' ---------------------------------------------------------------- rules the jobs rest on
 
     <Fact>
