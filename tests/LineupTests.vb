@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issues 10 and 11 through the running site: the lineup workspace (Lineup.aspx with its frames
+''' Issues 10, 11 and 16 through the running site: the lineup workspace (Lineup.aspx with its frames
 ''' Review.aspx and LineupImages.aspx), the lineup list, creating a lineup from a result, inserting
 ''' an uploaded face, the options, and editing lineup images (crop, face crop, zoom). A browser
 ''' loads the workspace's frames; the tests do the same, and post what the page's script posts.
@@ -324,6 +324,50 @@ Public Class LineupTests
         End Using
     End Sub
 
+    ' ---------------------------------------------------------------- issue 16: the face, saved lineups
+
+    <Fact>
+    Public Sub UseAsFaceOnAReviewImageShowsItWithEditFace()
+        Using oClient As New SiteClient()
+            Try
+                oClient.NameBrowser()
+                LogOnWithCase(oClient)
+                Workspace(oClient)
+                Dim oReview As SitePage = Find(oClient, Men)
+                Assert.Contains("data-action=""Face""", oReview.Html)
+                Dim sO_ID As String = ImageAttribute(oReview, 1, "O_ID")
+                oClient.Get("Lineup.aspx?Mode=0")
+                Dim oPage As SitePage = oClient.PostBack(Fields("txtSelectedO_ID", sO_ID & ",Review"), EventTarget:="InsertFace")
+                Dim sFace As String = Regex.Match(oPage.Html, "<img[^>]*id=""imgFace""[^>]*src=""([^""]+)""").Groups(1).Value
+                Assert.Equal(CType(Cell("SELECT ""Data"" FROM objects WHERE ""O_ID"" = CAST(? AS uuid)", sO_ID.Trim("{"c, "}"c)), Byte()), oClient.GetBytes(sFace))
+                Assert.Equal("/FaceCrop.aspx", oClient.PostBack(Fields("btnEditFace", "Edit Face")).Url.AbsolutePath)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LineupSavedWithoutANarrativeOpensAndSavesWithAnEmptyOne()
+        Using oClient As New SiteClient()
+            Try
+                LogOnWithCase(oClient)
+                Workspace(oClient)
+                Dim sOC_ID As String = FillLineup(oClient, {Face1}, Fields("btnSave.x", "1", "btnSave.y", "1")).FormFields()("txtOC_IDVal").Trim("{"c, "}"c)
+                oClient.Get("LineupList.aspx")
+                oClient.PostBack(Fields("btnOK", "Open"))
+                oClient.Get("LineupImages.aspx")
+                Dim oPage As SitePage = oClient.PostBack(Fields("btnNarrative.x", "1", "btnNarrative.y", "1"))
+                Assert.Equal("", oPage.FormFields()("txtNarrative"))
+                oClient.PostBack(Fields("btnOK", "OK"))
+                oClient.PostBack(Fields("btnSave.x", "1", "btnSave.y", "1"))
+                Assert.Equal("", CStr(Cell("SELECT ""Narrative"" FROM object_collections WHERE ""OC_ID"" = CAST(? AS uuid)", sOC_ID)))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
     ' ---------------------------------------------------------------- rules the jobs rest on
 
     <Fact>
@@ -334,7 +378,9 @@ Public Class LineupTests
                 Workspace(oClient)
                 Dim oPage As SitePage = FillLineup(oClient, {Face1, Face3, "{00000000-0000-0000-0006-000000000005}"}, Fields("btnSave.x", "1", "btnSave.y", "1"))
                 Dim sOC_ID As String = oPage.FormFields()("txtOC_IDVal").Trim("{"c, "}"c)
-                FillLineup(oClient, {Face1, "", "{00000000-0000-0000-0006-000000000005}"}, Fields("btnSave.x", "1", "btnSave.y", "1"))
+                ' Rem posts the slot empty; Save then posts the images the page shows
+                FillLineup(oClient, {Face1, "", "{00000000-0000-0000-0006-000000000005}"})
+                FillLineup(oClient, Slots(oClient.Get("LineupImages.aspx")), Fields("btnSave.x", "1", "btnSave.y", "1"))
                 Assert.Equal("1,3", CStr(Cell("SELECT string_agg(CAST(""Position"" AS text), ',' ORDER BY ""Position"") FROM object_collection_instances " &
                                                "WHERE ""OC_ID"" = CAST(? AS uuid)", sOC_ID)))
             Finally
