@@ -92,7 +92,7 @@ Public Class CompareTests
                 Dim oPage As SitePage = oClient.Get("SideBySideRow.aspx?SS_ID=" & CaseId & "&DF_ID=&FP_ID=" & Probe2Id & "&ResultType=1")
                 Assert.Contains(Probe2Image, ImageSource(oPage, "ProbeImage"))
                 oPage = oClient.Get("Results.aspx?SS_ID=" & CaseId & "&FP_ID=" & Probe2Id & "&DF_ID=&ResultType=1")
-                Dim sUrl As String = WebUtility.HtmlDecode(Regex.Match(oPage.Html, "id=""cellCompare1""[^>]*>\s*<a\b[^>]*href=""([^""]*)""").Groups(1).Value)
+                Dim sUrl As String = ResultsTests.Link(oPage, "cellCompare1")
                 Assert.StartsWith("Compare.aspx?SS_ID=" & CaseId & "&FP_ID=" & Probe2Id & "&", sUrl)
                 oPage = oClient.Get(sUrl)
                 Dim oFields As Dictionary(Of String, String) = oPage.FormFields()

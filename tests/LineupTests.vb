@@ -40,7 +40,7 @@ Public Class LineupTests
     End Function
 
     ''' <summary>Find (the review panel's post of the search form's criteria), then the wait page's refresh.</summary>
-    Private Shared Function Find(ByVal Client As SiteClient, ByVal Criteria As String) As SitePage
+    Friend Shared Function Find(ByVal Client As SiteClient, ByVal Criteria As String) As SitePage
         Client.Get("Review.aspx")
         Dim oPage As SitePage = Client.PostBack(Fields("txttempXMLData", Criteria, "txttempImageCategory", "FaceFront", "txttempCustomSearch", ""))
         Dim m As Match = Regex.Match(oPage.Html, "url=(SearchMessage\.aspx[^""]*)""")

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
 ' The licence is shared by every session of the site: the tests run one at a time.
@@ -91,11 +90,8 @@ Public Class LogonTests
         Using oClient As New SiteClient()
             oClient.LogOn("ADMIN", "admin")
             oClient.Get("Lineup.aspx?Mode=0")
-            oClient.Get("Review.aspx")
-            ' the review panel offers Goto once a search has found images (the search waits on SearchMessage.aspx)
-            Dim oWait As SitePage = oClient.PostBack(Fields("txttempXMLData", "<Record></Record>", "txttempImageCategory", "FaceFront", "txttempCustomSearch", ""))
-            oClient.Get(WebUtility.HtmlDecode(Regex.Match(oWait.Html, "url=(SearchMessage\.aspx[^""]*)""").Groups(1).Value))
-            Assert.Contains("name=""txtGotoPage""", oClient.Page.Html)
+            ' the review panel offers Goto once a search has found images
+            Assert.Contains("name=""txtGotoPage""", LineupTests.Find(oClient, "<Record></Record>").Html)
             ' a page number past any whole number fails in the review panel's Goto
             Dim oPage As SitePage = oClient.PostBack(Fields("txtGotoPage", "99999999999999999999", "btnGoto", "Goto"))
             Assert.Equal(HttpStatusCode.OK, oPage.Status)

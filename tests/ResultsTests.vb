@@ -62,7 +62,7 @@ Public Class ResultsTests
     End Function
 
     ''' <summary>The address of the link in the cell with this id, or Nothing.</summary>
-    Private Shared Function Link(ByVal Page As SitePage, ByVal CellId As String) As String
+    Friend Shared Function Link(ByVal Page As SitePage, ByVal CellId As String) As String
         Dim m As Match = Regex.Match(Page.Html, "id=""" & CellId & """[^>]*>\s*<a\b[^>]*href=""([^""]*)""")
         Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
     End Function
