@@ -387,7 +387,9 @@ ErrorHandler:
             m_LastError = "Please select a probe."
             Exit Function
         End If
-        If Len(GalleryAnnotations) <= 0 And Len(ProbeAnnotations) <= 0 Then
+        If Len(GalleryAnnotations) <= 0 And Len(ProbeAnnotations) <= 0 _
+            And ProbeRightEyeX = 0 And ProbeLeftEyeX = 0 And ProbeRightEyeY = 0 And ProbeLeftEyeY = 0 _
+            And GalleryRightEyeX = 0 And GalleryLeftEyeX = 0 And GalleryRightEyeY = 0 And GalleryLeftEyeY = 0 Then
             SaveAnnotations = 0
             Exit Function
         End If
@@ -476,7 +478,7 @@ ErrorHandler:
         End If
         SessionID = Me.Session.SessionID
 
-        TimeStr = Format(Now(), "yyyyMMddhhmmss")
+        TimeStr = Format(Now(), "yyyyMMddHHmmss")
 
         baseUrl = New System.Uri(Request.Url.GetLeftPart(System.UriPartial.Authority) + Request.ApplicationPath)
         URL = New System.Uri(baseUrl, Me.Page.ResolveUrl("ProbeInsert.asmx"))
@@ -514,6 +516,10 @@ ErrorHandler:
         FileName = "xml/" + FileBase + ".dwfr"
         FilePath = Server.MapPath(FileName)
         Call WriteFileText(FilePath, SendFileData, StrError)
+        If Len(StrError) > 0 Then
+            m_LastError = StrError
+            Exit Function
+        End If
         Cont = False
         ChartForEdge = 0
         Me.Session("WaitCount") = 1
