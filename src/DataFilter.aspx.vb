@@ -68,7 +68,7 @@ Public Class DataFilter
                 ScreenHeight = 768
             End If
 
-            If Not Me.Session("ScreenHeight") Is Nothing Then
+            If Not Me.Session("ScreenWidth") Is Nothing Then
                 ScreenWidth = CLng(Me.Session("ScreenWidth"))
             Else
                 ScreenWidth = 1024
@@ -77,6 +77,7 @@ Public Class DataFilter
             ' With the 1024 default, 1024 * 0.53 = 542.72 rounds to 543. That is over 400 and the
             ' width is over 800, so the values become 420 and 560.
             MaxHeight = CInt(ScreenWidth * 0.53)
+            Height = 560
 
             If MaxHeight > 400 And ScreenWidth > 800 Then
                 MaxHeight = 420
@@ -90,8 +91,7 @@ Public Class DataFilter
                 Height = CInt(ScreenHeight * 0.98)
             End If
 
-            ' MaxHeight sets the frame's Width attribute. Height is assigned only in the branches
-            ' above, so it stays 0 when the width is 800 or less.
+            ' MaxHeight sets the frame's Width attribute.
             frameForm.Attributes("Width") = CStr(MaxHeight)
             frameForm.Attributes("Height") = CStr(Height)
 
@@ -340,6 +340,11 @@ PageLoadError:
 
         frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=UniversalRetrieve&D_ID=" & D_ID)
 
+        If rc <> 0 Then
+            Call SetErrorMessage(m_PMSearchDB.LastError.ToString, True)
+            Exit Function
+        End If
+
         Return Result_Success
 
 PageLoadError:
@@ -392,8 +397,8 @@ PageLoadError:
 
         Me.Session("SearchID") = m_SearchID
 
-        ' Passes the literal "English" here, while Save passes Session("Language").
-        rc = SaveSearchValues(Me.Session("DSN"), Me.Session("DBUserName"), Me.Session("DBPassword"), Me.Session("Site"), Me.Session("UserName"), Me.Session("Password"), "English", m_SearchDBSearch, m_SearchRecord, m_SearchDB, txttempXMLData.Value.ToString, m_SearchID, strErrMsg)
+        ' Passes Session("Language"), as Save does.
+        rc = SaveSearchValues(Me.Session("DSN"), Me.Session("DBUserName"), Me.Session("DBPassword"), Me.Session("Site"), Me.Session("UserName"), Me.Session("Password"), Me.Session("Language"), m_SearchDBSearch, m_SearchRecord, m_SearchDB, txttempXMLData.Value.ToString, m_SearchID, strErrMsg)
         If rc <> 0 Then
             Call SetErrorMessage(strErrMsg, True)
             Exit Sub
