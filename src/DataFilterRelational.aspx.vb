@@ -40,7 +40,7 @@ Public Class DataFilterRelational
                 Else
                     sScreenHeight = 768
                 End If
-                If Not Session("ScreenHeight") Is Nothing Then
+                If Not Session("ScreenWidth") Is Nothing Then
                     sScreenWidth = CLng(Session("ScreenWidth"))
                 Else
                     sScreenWidth = 1024
@@ -48,6 +48,7 @@ Public Class DataFilterRelational
 
                 'Don't use screen center, as the tree view will cover the right side entirely
                 FrameWidth = CInt(sScreenWidth * 0.53)
+                FrameHeight = 560
 
                 If FrameWidth > 400 And sScreenWidth > 800 Then
                     FrameWidth = 420
@@ -86,15 +87,16 @@ DB_Problem:
                 ' The last item in DB_Search_Level is the current, deepest level, so an unknown
                 ' D_ID falls back to the level that was pushed most recently.
                 oDBLvl = CType(oDBLvls.Item(oDBLvls.Count), clsDBLevel)    'Fall back on the latest Lvl value
+                Resume DB_Set
 
 DB_Set:
                 ' Restore the page-wide handler so later errors are not treated as a missing
                 ' level.
                 On Error GoTo Page_Load_Err
 
-                ' The frame is given the D_ID from the query string as it stands, while the hidden
-                ' field and the description below use the level that was resolved.
-                frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=UniversalRetrieve&D_ID=" + Server.UrlEncode(D_ID))
+                ' The frame, the hidden field and the description below use the level that was
+                ' resolved.
+                frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=UniversalRetrieve&D_ID=" + Server.UrlEncode(oDBLvl.D_ID))
                 ' The button's postback goes ahead only when RetrieveSearchData returns true.
                 btnFind.Attributes.Add("onclick", "return RetrieveSearchData();")
                 txttempD_ID.Value = oDBLvl.D_ID
@@ -530,7 +532,7 @@ SearchDB_Err:
             oSearchDB.DBPassword = CStr(Session("DBPassword"))
             oSearchDB.Site = CStr(Session("Site"))
             oSearchDB.UserName = CStr(Session("UserName"))
-            oSearchDB.DeleteByD_ID(R_ID, oDBLvl.D_ID)
+            ReturnCode = oSearchDB.DeleteByD_ID(R_ID, oDBLvl.D_ID)
 
             If ReturnCode <> 0 Then
                 SetErrorMessage(oSearchDB.LastError.ToString, True)
