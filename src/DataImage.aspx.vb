@@ -77,7 +77,7 @@ Public Class DataDisplay
             myScreenHeight = 768
         End If
 
-        If Not Session("ScreenHeight") Is Nothing Then
+        If Not Session("ScreenWidth") Is Nothing Then
             myScreenWidth = CLng(Session("ScreenWidth"))
         Else
             myScreenWidth = 1024
