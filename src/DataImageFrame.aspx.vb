@@ -47,6 +47,7 @@ Partial Public Class DataDisplayFrame
             myclsDBLevel.Parent_R_ID = myDBLevel.R_ID
             myclsDBLevel.Top_R_ID = myDBLevel.Top_R_ID
 
+            If myCollection.Contains(myDB_ID) Then myCollection.Remove(myDB_ID)
             myCollection.Add(myclsDBLevel, myDB_ID, Nothing, Nothing)
 
             Response.Redirect("DataRelationalList.aspx", True)
