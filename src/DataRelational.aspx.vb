@@ -42,6 +42,7 @@ Public Class DataRelational
 
 UseLastLevel:
 			objDbInfo = colDBDisplayList.Item(colDBDisplayList.Count)
+			Resume LevelFound
 
 LevelFound:
 			On Error GoTo PageError
