@@ -397,8 +397,8 @@ Public Class DataRelationalList
             Return
         End If
 
-        ' The stored ResultPage replaces e.NewPageIndex before binding.
-        datagridRelationalList.CurrentPageIndex = DBInfo.ResultPage
+        ' The requested e.NewPageIndex is kept for binding.
+        datagridRelationalList.CurrentPageIndex = e.NewPageIndex
         datagridRelationalList.SelectedIndex = DBInfo.ResultItem
 
         BindXMLData()
