@@ -189,8 +189,8 @@ ErrorHandler:
 
         ' if we are still waiting for the search to complete,
         ' we're done
-        If bDone = True Then
-            ' When bDone is True, Waiting stays True and the page keeps refreshing. Only a False
+        If bDone = False Then
+            ' When bDone is False, Waiting stays True and the page keeps refreshing. Only a True
             ' bDone reaches the code below and ends the wait.
             ProcessMessage = lSUCCESS
             Exit Function

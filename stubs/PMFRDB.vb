@@ -797,10 +797,10 @@ Namespace PMFRDB
             End Try
         End Function
 
-        ''' <summary>Pending = True while the enhancement tool started for SessionID has not reported back.</summary>
-        Public Function EnchanceCheck(ByVal SessionID As String, ByRef Pending As Boolean) As Integer
+        ''' <summary>Done = True once the enhancement tool started for SessionID has reported back.</summary>
+        Public Function EnchanceCheck(ByVal SessionID As String, ByRef Done As Boolean) As Integer
             Try
-                Pending = FRCommon.Scalar(Me, "SELECT 1 FROM fr_enhancements WHERE [SessionID] = ?", Trim(FRCommon.Nz(SessionID))) IsNot Nothing
+                Done = FRCommon.Scalar(Me, "SELECT 1 FROM fr_enhancements WHERE [SessionID] = ?", Trim(FRCommon.Nz(SessionID))) Is Nothing
                 Return 0
             Catch ex As Exception
                 Return Fail(ex)
