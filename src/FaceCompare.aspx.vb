@@ -269,8 +269,7 @@ ErrHandler:
         End If
 
         ProcessID = Me.Session.SessionID
-        ' "hh" is the 12-hour hour, so 13:00 and 01:00 both give "01".
-        DateTimeString = Format(Now(), "yyyyMMddhhmmss")
+        DateTimeString = Format(Now(), "yyyyMMddHHmmss")
         ' Scheme, host and port plus the application path. ProbeInsert.asmx is resolved
         ' against it to give the absolute URL handed to the tool.
         fi = New Uri(Request.Url.GetLeftPart(System.UriPartial.Authority) _
@@ -286,7 +285,7 @@ ErrHandler:
         XMLFilename = XMLFilename & "Site: " & Me.Session.Item("Site") & vbCrLf
         XMLFilename = XMLFilename & "UserName: " & Me.Session.Item("UserName") & vbCrLf
         XMLFilename = XMLFilename & "O_ID: " & Probe.O_ID & vbCrLf
-        XMLFilename = XMLFilename & "O_ID2: " & O_ID & vbCrLf
+        XMLFilename = XMLFilename & "O_ID2: " & O_ID.Replace(vbCr, "").Replace(vbLf, "") & vbCrLf
         ' Only the session value "TRUE" gives ON; anything else, including a missing value,
         ' gives OFF.
         If (Me.Session.Item("PoseEnabled") = "TRUE") Then
@@ -312,6 +311,10 @@ ErrHandler:
         FullFilename = Server.MapPath(RelativeFilename)
 
         WriteFileText(FullFilename, XMLFilename, WriteError)
+        If Not System.IO.File.Exists(FullFilename) Then
+            m_LastError = "CompareForEdge failed. " & WriteError
+            Exit Function
+        End If
 
 
         ' Set before the redirect because Redirect with True ends the request.
