@@ -93,7 +93,7 @@ Public Class ImageDisplay
         Else
             sHeight = 768
         End If
-        If Not (Session("ScreenHeight") Is Nothing) Then
+        If Not (Session("ScreenWidth") Is Nothing) Then
             sWidth = CLng(Session("ScreenWidth"))
         Else
             sWidth = 1024
