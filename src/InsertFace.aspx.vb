@@ -76,7 +76,8 @@ Public Class InsertFace
                     And (Not txtFilename.PostedFile.ContentType.ToLower = "image/jpg") _
                     And (Not txtFilename.PostedFile.ContentType.ToLower = "image/gif") _
                     And (Not txtFilename.PostedFile.ContentType.ToLower = "image/bmp") _
-                    And (Not txtFilename.PostedFile.ContentType.ToLower = "image/x-png") Then
+                    And (Not txtFilename.PostedFile.ContentType.ToLower = "image/x-png") _
+                    And (Not txtFilename.PostedFile.ContentType.ToLower = "image/png") Then
                 lblError.Text = "Not a valid image."
                 lblError.Visible = True
                 Exit Sub
@@ -98,12 +99,14 @@ Public Class InsertFace
         ' the images folder.
         JpegFileName = Me.Server.MapPath("images/" & mGuid.ToString & ".jpg")
         uploadedimage.Save(JpegFileName, System.Drawing.Imaging.ImageFormat.Jpeg)
+        uploadedimage.Dispose()
 
         'Read the jpeg file
         myfilestream = New FileStream(JpegFileName, FileMode.Open, FileAccess.Read)
-        ReDim myByteArrayN(CInt(myfilestream.Length))
+        ReDim myByteArrayN(CInt(myfilestream.Length) - 1)
         myfilestream.Read(myByteArrayN, 0, CInt(myfilestream.Length))
         myfilestream.Close()
+        File.Delete(JpegFileName)
 
         'Add the face to the lineup
         Dim SuspectD_ID = ConfigurationManager.AppSettings("SuspectD_ID")
