@@ -39,6 +39,10 @@ Partial Public Class Lineup
 
         If Not (Me.Session.Item("ReviewPanelInfo") Is Nothing) Then
             LineupPanelInfo = Me.Session.Item("ReviewPanelInfo")
+        Else
+            ' No review panel yet, so there are no review flags to set or clear.
+            Set_Selected_Image = Success
+            Exit Function
         End If
 
         With LineupPanelInfo
