@@ -659,8 +659,9 @@ ProcError:
         strOrigFileName = Server.MapPath("images/" + strFileName + ".org.jpg")
 
         'write the image into the images folder
+        bytDataOrig = bytData
         FileOpen(intFreeFile, strOrigFileName, OpenMode.Binary)
-        FilePut(intFreeFile, bytData)
+        FilePut(intFreeFile, bytDataOrig)
         FileClose()
 
         Session.Add("FaceLoaded", True)
@@ -923,7 +924,7 @@ ProcError:
 
         'need to create a new search
         strD_ID = CStr(Session("D_ID"))
-        Call objSearch.Create(strD_ID, lngSearchID)
+        lngErrNumber = objSearch.Create(strD_ID, lngSearchID)
         If lngErrNumber Then
             Call SetErrorMessage(objSearch.LastError.ToString, True)
             Exit Sub
