@@ -68,6 +68,7 @@ Partial Public Class Lineup
 				Me.SetErrorMessage(ptmpMsg, True)
 				Exit Sub
 			End If
+			Me.txtLineupImagesInfo.Value = ""
 		End If
 
 		' Only "Review" or "Lineup" toggles a panel; any other event argument leaves the layout as
