@@ -53,13 +53,6 @@ Partial Public Class Lineup
             Session("LineupPanelInfo") = oPanelInfo
         End If
 
-        ' A lineup that already holds images is left unchanged; only the selection field is set.
-        If oPanelInfo.ImageCollection.Count > 0 Then
-            txtSelectedO_ID.Value = sBracedO_ID & ",Lineup"
-            SetupInsertCandidateSimilarLl = 0
-            Exit Function
-        End If
-
         iCount = 0
         iLastPosition = 0
         bContinue = True
