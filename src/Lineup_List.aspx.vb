@@ -275,6 +275,7 @@ ProcError:
         'parameters:  standard
         'returns: nothing   
         datagridLineupList.CurrentPageIndex = e.NewPageIndex
+        datagridLineupList.SelectedIndex = 0
         BindXMLData()
         NavInit()
     End Sub
@@ -491,6 +492,9 @@ ProcError:
                     datagridLineupList.CurrentPageIndex -= 1
                 End If
                 BindXMLData()
+                If datagridLineupList.SelectedIndex >= datagridLineupList.Items.Count Then
+                    datagridLineupList.SelectedIndex = datagridLineupList.Items.Count - 1
+                End If
                 NavInit()
             End If
         End If
