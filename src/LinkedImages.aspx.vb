@@ -301,6 +301,11 @@ Public Class LinkedImages
             cellReturn.Text = ""
         End If
 
+        If (ReturnCode <> 0) Then
+            cellStatus.Text = Server.HtmlEncode(m_LastError)
+            Exit Sub
+        End If
+
         ' With no results the page stays blank, but the Return link set above is kept because
         ' DisplayBlank does not touch cellReturn.
         If (m_ResultList.Count = 0) Then
@@ -794,6 +799,11 @@ Public Class LinkedImages
         ' is redisplayed in place instead of advancing past the end.
         If (m_ResultList.ReQueryNeeded) Then
             ReturnCode = GetCompleteResults()
+            If (ReturnCode <> 0) Then
+                DisplayBlank()
+                cellStatus.Text = Server.HtmlEncode(m_LastError)
+                Exit Sub
+            End If
             If (m_ResultList.DisplayPosition + NumImages > m_ResultList.Count) Then
                 DisplayCurrent()
                 Exit Sub
@@ -1107,6 +1117,11 @@ ErrorHandler:
         ' without moving.
         If (m_ResultList.ReQueryNeeded) Then
             ReturnCode = GetCompleteResults()
+            If (ReturnCode <> 0) Then
+                DisplayBlank()
+                cellStatus.Text = Server.HtmlEncode(m_LastError)
+                Exit Sub
+            End If
             If (m_ResultList.DisplayPosition + NumImages > m_ResultList.Count) Then
                 DisplayCurrent()
                 Exit Sub
