@@ -302,7 +302,7 @@ ErrorHandler:
             Throw New Exception(oPMOS.LastError)
         End If
 
-        PasswordExpired = bPasswordIsValid
+        PasswordExpired = Not bPasswordIsValid
 
     End Function
 
@@ -963,6 +963,8 @@ ErrorHandler:
 
         'Initialize the D_IDPos - determine if D_ID exists
         D_IDPos = -1
+        SearchProcPos = -1
+        AlertProcPos = -1
 
         For ii = 0 To UBound(ColumnName)
             Select Case ColumnName(ii)
@@ -1115,6 +1117,8 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
+        RetrieveLanguageCode = 1
+
         objUserDBPrefDB = New PMUserDBPrefDB.clsPMUserDBPrefDB
 
         objUserDBPrefDB.DSN = Session("DSN")
@@ -1129,6 +1133,8 @@ ErrorHandler:
             SetErrorMessage(objUserDBPrefDB.LastError, False)
             Exit Function
         End If
+
+        RetrieveLanguageCode = 0
 
         Exit Function
 
@@ -1977,7 +1983,7 @@ ErrorHandler:
         'Get the lineup labels
         LinupLabelPos = FindIndex(ColumnName, "Label")
         If LinupLabelPos = 0 Then
-            SetErrorMessage(objSite.LastError, False)
+            SetErrorMessage("Column not found in result set.", False, "Label")
             objSite = Nothing
             Exit Function
         End If
@@ -2037,8 +2043,6 @@ ErrorHandler:
         LineupMode = "0"
 
         If NumRecords > 0 Then
-
-            LineupMode = ColumnData(FullModeIDPos)
 
             'get search mode id, name, desc and title position in ColumnName array.
             FullModeIDPos = FindIndex(ColumnName, "SM_ID")
@@ -2157,6 +2161,10 @@ ErrorHandler:
 
         'Initialize the database modes object
         intRetVal = objDatabaseMode.Init(strColumnName, strColumnData, lngNumRows)
+        If intRetVal <> 0 Then
+            SetErrorMessage("Unable to initialize database modes.", False)
+            Exit Function
+        End If
 
         Session("DatabaseModes") = objDatabaseMode
 

@@ -51,15 +51,15 @@ Namespace PMOS
         End Function
 
         ''' <summary>
-        ''' PasswordExpired is True when the user's password has expired (DT_PasswordExpires in the
+        ''' PasswordIsValid is False when the user's password has expired (DT_PasswordExpires in the
         ''' past); a user without an expiry date never expires. DateExpires is that date.
         ''' </summary>
-        Public Function GetPasswordExpiration(ByVal SiteCode As String, ByRef PasswordExpired As Boolean, ByRef DateExpires As Date) As Integer
+        Public Function GetPasswordExpiration(ByVal SiteCode As String, ByRef PasswordIsValid As Boolean, ByRef DateExpires As Date) As Integer
             Dim sColumns() As String = Nothing, sData() As String = Nothing, nCount As Integer
             If Query("SELECT [DT_PasswordExpires], CASE WHEN [DT_PasswordExpires] <= now() THEN 1 ELSE 0 END AS [Expired] " &
                      "FROM users WHERE upper([UserName]) = upper(?)", sColumns, sData, nCount, UserName) <> 0 Then Return 1
             If nCount = 0 Then Return Fail("User " & UserName & " is not registered.")
-            PasswordExpired = (sData(1) = "1")
+            PasswordIsValid = (sData(1) = "0")
             DateExpires = If(sData(0) = "", Date.MaxValue, CDate(sData(0)))
             Return 0
         End Function
