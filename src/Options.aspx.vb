@@ -456,10 +456,10 @@ ErrorHandler:
         ElseIf Not IsNumeric(txtLineupCols.Text) Then
             Call SetErrorMessage("Lineup columns must be numeric.", False)
             Return (1)
-        ElseIf CLng(txtReviewCols.Text) * CLng(txtReviewRows.Text) > 100 Then
+        ElseIf CDbl(txtReviewCols.Text) < 1 Or CDbl(txtReviewRows.Text) < 1 Or CDbl(txtReviewCols.Text) * CDbl(txtReviewRows.Text) > 100 Then
             Call SetErrorMessage(ERROR_MSG, False, "Review Panel")
             Return (1)
-        ElseIf CLng(txtLineupCols.Text) * CLng(txtLineupRows.Text) > 100 Then
+        ElseIf CDbl(txtLineupCols.Text) < 1 Or CDbl(txtLineupRows.Text) < 1 Or CDbl(txtLineupCols.Text) * CDbl(txtLineupRows.Text) > 100 Then
             Call SetErrorMessage(ERROR_MSG, False, "Lineup Panel")
             Return (1)
         End If
@@ -491,8 +491,8 @@ ErrorHandler:
             iMaxImagesBefore = iRowBefore * iColBefore
 
 
-            ' A zero row or column count passes the numeric checks, and dividing by it below
-            ' raises an error, which the handler rethrows.
+            ' The checks above keep the row and column counts at 1 or more, so the division below
+            ' has a nonzero divisor.
             iMaxImagesAfter = oUserPref.Review_Rows * oUserPref.Review_Cols
 
             If oReviewPanelInfo.CurrentPage > 1 Then
@@ -501,7 +501,7 @@ ErrorHandler:
                 ' the remainder check makes it page 2, and page 2 holds images 26 to 50.
                 iPageOfFirstImage = oReviewPanelInfo.CurrentPage * iMaxImagesBefore - iMaxImagesBefore + 1
                 iNewPage = Fix(iPageOfFirstImage / iMaxImagesAfter)
-                If iNewPage Mod iMaxImagesAfter > 0 Then
+                If iPageOfFirstImage Mod iMaxImagesAfter > 0 Then
                     iNewPage = iNewPage + 1
                 ElseIf iNewPage = 0 Then
                     iNewPage = 1
@@ -719,7 +719,7 @@ ErrorHandler:
         For lRowIndex = 0 To lNumRows - 1
             Me.lstLanguage.Items.Add(New WebControls.ListItem(sDescript(lRowIndex * lNumCols + lIDIndex), sDescript(lRowIndex * lNumCols + lLangIndex)))
             'positions the selected item on the current index
-            If Me.Session("Language") = sDescript(lRowIndex * lNumCols + lIDIndex) Then lSelectedIndex = lRowIndex
+            If Me.Session("Language") = sDescript(lRowIndex * lNumCols + lLangIndex) Then lSelectedIndex = lRowIndex
 
         Next lRowIndex
         'select the chosen language item 
