@@ -97,6 +97,7 @@ Public Class PasswordChange
 
         ' Clearing the flag lets Close and the other pages proceed normally.
         Session("PasswordExpired") = "FALSE"
+        On Error GoTo 0
         Response.Redirect("Sessions.aspx", True)
         Exit Sub
 SubError:
