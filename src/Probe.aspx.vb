@@ -75,9 +75,9 @@ Partial Public Class Probe
             Dim v_ContentType As String = txtFilename.PostedFile.ContentType.ToLower
 
             ' The browser-reported type must match one of these exact lowercase strings; any other
-            ' value, such as image/png, falls through to "Not a valid image."
+            ' value falls through to "Not a valid image."
             Select Case v_ContentType
-                Case "image/pjpeg", "image/jpeg", "image/jpg", "image/gif", "image/bmp", "image/x-png"
+                Case "image/pjpeg", "image/jpeg", "image/jpg", "image/gif", "image/bmp", "image/x-png", "image/png"
                     Dim ContentLength As Int32 = txtFilename.PostedFile.ContentLength
                     Dim v_oStream As System.IO.Stream
                     v_oStream = txtFilename.PostedFile.InputStream
@@ -88,9 +88,16 @@ Partial Public Class Probe
                     v_oStream.Close()
 
                     Dim tmpImg As Image
-                    ' Throws when the bytes cannot be decoded as an image; there is no handler in
-                    ' this method.
-                    tmpImg = Image.FromStream(New MemoryStream(m))
+                    ' Throws when the bytes cannot be decoded as an image; that case is reported
+                    ' as not a valid image.
+                    Dim ms As New MemoryStream(m)
+                    Try
+                        tmpImg = Image.FromStream(ms)
+                    Catch ex As ArgumentException
+                        ms.Dispose()
+                        SetErrorMessage("Not a valid image.", False, Nothing)
+                        Exit Sub
+                    End Try
 
                     Dim img As Image = tmpImg
                     Dim guid As System.Guid = System.Guid.NewGuid()
@@ -138,10 +145,13 @@ Partial Public Class Probe
                     End If
 
 
+                    tmpImg.Dispose()
+                    ms.Dispose()
+
                     ' The JPEG is read back from disk so the stored bytes match the saved file.
-                    ' The array again has Length + 1 elements.
+                    ' The array is sized to the file length.
                     Dim fs As New FileStream(jpgpath, FileMode.Open, FileAccess.Read)
-                    m = New [Byte](CInt(fs.Length)) {}
+                    m = New [Byte](CInt(fs.Length) - 1) {}
                     fs.Read(m, 0, CInt(fs.Length))
                     Call fs.Close()
 
@@ -166,6 +176,8 @@ Partial Public Class Probe
 
                     If v_Err <> 0 Then
                         SetErrorMessage(oSRCDB.LastError, False, Nothing)
+                        File.Delete(jpgpath)
+                        If v_processbmp = True Then File.Delete(bmppath)
                         Exit Sub
                     End If
 
@@ -173,14 +185,16 @@ Partial Public Class Probe
                     ' records.
                     If v_processbmp = True Then
                         fs = New FileStream(bmppath, FileMode.Open, FileAccess.Read)
-                        m = New [Byte](CInt(fs.Length)) {}
+                        m = New [Byte](CInt(fs.Length) - 1) {}
                         fs.Read(m, 0, CInt(fs.Length))
                         Call fs.Close()
+                        File.Delete(bmppath)
                         v_Err = oSRCDB.InsertLlNoSecurity(m, "Image", "Retrievable", "DigitalCamera", _
                                                         "File", "NONE", "BMP", 0, v_BMPMsg, _
                                                         "", "", 0, 0, "", v_BMPO_ID)
                         If v_Err <> 0 Then
                             SetErrorMessage(oSRCDB.LastError, False, Nothing)
+                            File.Delete(jpgpath)
                             Exit Sub
                         End If
                     End If
@@ -205,6 +219,7 @@ Partial Public Class Probe
 
                     If v_Err <> 0 Then
                         SetErrorMessage(oPMFRDB.LastError, False, Nothing)
+                        File.Delete(jpgpath)
                         Exit Sub
                     End If
 
