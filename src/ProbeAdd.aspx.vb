@@ -68,6 +68,11 @@ Public Class ProbeAdd
 
         'perform the probe adds
         RetVal = AddProbe(SS_ID, O_ID)
+        If RetVal <> 0 Then
+            'show the failure instead of returning to the parent window
+            lblError.Text = Server.HtmlEncode(m_LastError)
+            Exit Sub
+        End If
 
         '****************************************************
         'clear any searches
