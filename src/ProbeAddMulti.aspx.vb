@@ -36,6 +36,7 @@ Public Class ProbeAddMulti
         If Not Request.Form("txtOKCancel") Is Nothing Then
             If Request.Form("txtOKCancel") = "ERROR" Then
                 'an error occurred so display the error
+                DisplayError("An error occurred while uploading the probe.")
                 Exit Sub
             Else
                 'every other return is considered a success
