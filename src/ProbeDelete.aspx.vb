@@ -27,6 +27,8 @@ Public Class ProbeDelete
             Exit Sub
         End If
 
+        If IsPostBack Then Exit Sub
+
         'delete the probe
         RetVal = DeleteProbe(FP_ID, SS_ID)
 
