@@ -443,6 +443,7 @@ ErrorHandler:
             SetErrorMessage(ImageFRDB.LastError, False)
             Return FunctionReturn
         End If
+        ConvertImageDataToByte(BinaryImageData, Image)
         ImageFileName = Server.MapPath("images/{" & ReturnedID & "}.0.jpg")
         Results = WriteFile(ImageFileName, Image, UBound(Image) + 1, m_LastError)
         If Results <> 0 Then
@@ -498,7 +499,7 @@ ErrorHandler:
         'the XML file with this url. It will alert the page if any enhancement is
         'completed. 
         SessionID = Session.SessionID
-        Tag = Format(Now(), "yyyyMMddhhmmss")
+        Tag = Format(Now(), "yyyyMMddHHmmss")
         uri1 = New System.Uri(String.Concat(Request.Url.GetLeftPart(UriPartial.Authority), Request.ApplicationPath))
         uri2 = New System.Uri(uri1, Me.Page.ResolveUrl("ProbeInsert.asmx"))
         URL = uri2.ToString()
