@@ -200,7 +200,11 @@ ErrorHandler:
 			Exit Sub
 		End If
 
-		oDBLevels.Add(aDBLevel, sContext,  ,)
+		If oDBLevels.Contains(sContext) Then
+			oDBLevels.Add(aDBLevel)
+		Else
+			oDBLevels.Add(aDBLevel, sContext,  ,)
+		End If
 
 		Response.Redirect("Relational.aspx", True)
 
