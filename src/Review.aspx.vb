@@ -1181,7 +1181,7 @@ DisplayStatus_Err:
         End If
 
         If LastErr <> 0 Then
-            Set_Error(ObjectDB.LastError)
+            Set_Error(LinkDB.LastError)
             Return RV
         End If
 
@@ -1348,6 +1348,7 @@ Retrieve_AssociatedImages_Err:
             Image = New clsLineupImage
             Image.O_ID = ViewedData(PSData + iViewedImage)
             Image.ImageCategory = ViewedData(PSData + ImageCategory)
+            Image.Position = I
             ImageCollection.Add(Image, CStr(I))
             PSData = PSData + ColCount
         Next I
