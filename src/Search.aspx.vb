@@ -89,6 +89,7 @@ Partial Public Class Search
             End If
 
             iFormWidth = scrWidth * 0.53
+            iFormHeight = 560
             If iFormWidth > 400 And scrWidth > 800 Then
                 iFormWidth = 420
                 iFormHeight = 560
@@ -230,6 +231,11 @@ PageLoadError:
         iReturn = cSrchDBO.SetDefaultSearch(DefaultProc, SearchID)
         ' this displays the search form
         frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=UniversalRetrieve&D_ID=" & D_ID)
+        If iReturn <> 0 Then
+            SetErrorMessage(cSrchDBO.LastError.ToString, True)
+            SetDefaultSearch = 1
+            Exit Function
+        End If
         SetDefaultSearch = 0
         Exit Function
 
@@ -439,6 +445,10 @@ SearchError:
         If Session("SearchLog") = "ON" Then
             iReturn = LogSearch(Session("DSN"), Session("DBUserName"), Session("DBPassword"), Session("Site"), Session("SI_ID"), _
                 Session("UserName"), Session("Password"), cSrchDBO, SearchID, LastError)
+            If iReturn <> 0 Then
+                m_LastError = LastError
+                Exit Function
+            End If
         End If
 
         Save = 0
@@ -602,7 +612,7 @@ SearchError:
                 For NumColumns = 1 To SResult.FieldVals.Count
 
                     FieldVal = SResult.FieldVals.Item(NumColumns)
-                    Cell1.Text = Cell1.Text + "<br/><span class=""spanWhite"">" + Trim(FieldVal.Prompt + " " + FieldVal.FieldVal) + "</span>"
+                    Cell1.Text = Cell1.Text + "<br/><span class=""spanWhite"">" + HttpUtility.HtmlEncode(Trim(FieldVal.Prompt + " " + FieldVal.FieldVal)) + "</span>"
                 Next
 
                 'add links for viewing searched info
