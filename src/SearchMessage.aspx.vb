@@ -57,10 +57,10 @@ Partial Public Class SearchMessage
         Dim ImageCategoryC_ID As String
         Dim ErrorMessage As String
         Dim OC_ID As String
-        Dim ImageCategory As String
+        Dim ImageCategory As String = ""
         Dim SearchType As String
         Dim SearchProc As String
-        Dim LineupSearchCriteria As String
+        Dim LineupSearchCriteria As String = ""
         Dim UserRights As clsUserRights
         Dim AllDatabases As Boolean
         Dim Multiple As Boolean
@@ -289,8 +289,8 @@ Partial Public Class SearchMessage
                             End If
                         Else
                             ReturnCode = ISGroup.CalculateImage(SearchID, UniverseSize, Matches)
-                            If ReturnCode = 0 Then
-
+                            If ReturnCode <> 0 Then
+                                GoTo SQLSearchStart
                             End If
                         End If
                         ReviewPanelInfo.SearchType = "IndexServer"
@@ -303,7 +303,7 @@ Partial Public Class SearchMessage
                     End If
                 End If
 ' Reached when the preference SearchType is not 0, when index server Init fails, or when the
-' category count fails.
+' category or image count fails.
 SQLSearchStart:
                 If ImageCategory.ToString <> "" Then
                     ReturnCode = SearchDB.RetrieveObjByCat(SearchID, ImageCategoryC_ID, ObjectList, RecordList, Matches)
