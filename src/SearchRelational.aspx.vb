@@ -63,7 +63,7 @@ Partial Class SearchRelational
                     HSession = 768
                 End If
 
-                If (Not (Me.Session("ScreenHeight") Is Nothing)) Then
+                If (Not (Me.Session("ScreenWidth") Is Nothing)) Then
                     WSession = CType(Me.Session("ScreenWidth"), Long)
                 Else
                     WSession = 1024
@@ -71,6 +71,7 @@ Partial Class SearchRelational
 
                 'Monitor size >= 13"
                 intFrameWidth = CType(WSession * 0.53, Integer)
+                dblFrameHeight = CType(HSession * 0.98, Integer)
                 If intFrameWidth > 400 And WSession > 800 Then
                     intFrameWidth = 420
                     dblFrameHeight = 560
@@ -108,12 +109,13 @@ NoItem:
                 ' Collection is 1-based, so Count is the last (deepest) level pushed by
                 ' Relational_Click.
                 oDBLevel = CType(oDBLevels(oDBLevels.Count), clsDBLevel)
+                Resume ParseLevel
 ParseLevel:
                 ' Handling is restored only after the lookup, so only the lookup falls back to the
                 ' last level.
                 On Error GoTo PageLoadError
                 'Set attrib to pass to htmlgenericcontrol runat=server
-                Me.frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=" & "UniversalRetrieve" & "&D_ID=" & HttpUtility.UrlEncode(CType(query, String)))
+                Me.frameForm.Attributes.Add("src", "./TabbedForm.aspx?Type=" & "UniversalRetrieve" & "&D_ID=" & HttpUtility.UrlEncode(CType(oDBLevel.D_ID, String)))
 
                 'Attach javascript function here to make sure all required fields are filled in correctly
                 Me.btnFind.Attributes.Add("onclick", "return RetrieveSearchData();")
@@ -266,7 +268,7 @@ ErrorHandler:
         m_Session.SearchId = currSearchID
 
         'Save the XML buffer into the DB
-        retval = modSearch.SaveSearchValues(Session("DSN"), Session("DBUserName"), Session("DBPassword"), Session("Site"), Session("UserName"), Session("Password"), "English", _
+        retval = modSearch.SaveSearchValues(Session("DSN"), Session("DBUserName"), Session("DBPassword"), Session("Site"), Session("UserName"), Session("Password"), Session("Language"), _
                                             objRecordDB, objRecord, objSearchDB, txttempXMLData.Value.ToString, currSearchID, ErrMsg)
 
         If retval Then
@@ -419,7 +421,7 @@ ErrorHandler:
         m_Session.SearchId = currSearchID
 
         'Save the XML buffer into the DB
-        retval = modSearch.SaveSearchValues(Session("DSN"), Session("DBUserName"), Session("DBPassword"), Session("Site"), Session("UserName"), Session("Password"), "English", _
+        retval = modSearch.SaveSearchValues(Session("DSN"), Session("DBUserName"), Session("DBPassword"), Session("Site"), Session("UserName"), Session("Password"), Session("Language"), _
                                             objRecordDB, objRecord, objSearchDB, txttempXMLData.Value.ToString, currSearchID, ErrMsg)
 
         If retval Then
@@ -556,7 +558,7 @@ ErrorHandler:
 
             ' Only the current level's values are removed from the search, and other levels keep
             ' their criteria.
-            searchdb.DeleteByD_ID(currSearchID, CurrDB.D_ID)
+            retval = searchdb.DeleteByD_ID(currSearchID, CurrDB.D_ID)
 
             If retval Then
                 SetErrorMessage(searchdb.LastError.ToString, True)
