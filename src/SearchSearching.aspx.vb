@@ -89,6 +89,7 @@ Public Class SearchSearching
 			lblError.Visible = True
 			lblMessage.Text = "Searching has aborted."
 			Session("SearchSearching") = "NO"
+			btnCtlReturn.Enabled = True
 			Exit Sub
 		End If
 
