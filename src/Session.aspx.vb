@@ -1059,6 +1059,7 @@ ErrorHandler:
 
         If myError <> 0 Then
             SetErrorMessage(m_LastError, False)
+            Display()
             Exit Sub
         End If
 
@@ -1123,6 +1124,7 @@ ErrorHandler:
 
         If myError <> 0 Then
             SetErrorMessage(m_LastError, False)
+            Display()
             Exit Sub
         End If
 
@@ -1427,6 +1429,7 @@ ErrorHandler:
 
         If myError <> 0 Then
             SetErrorMessage(m_LastError, False)
+            Display()
             Exit Sub
         End If
 
