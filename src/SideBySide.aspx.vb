@@ -271,6 +271,8 @@ ErrHandler:
         ' was, and ReQueryNeeded stays set, so the next request tries again.
         If intResult <> 0 Then
             m_LastError = FRDB.LastError
+            lblError.Text = m_LastError
+            lblError.Visible = True
             Return intReturn
         End If
 
@@ -413,6 +415,11 @@ ErrHandler:
                 intReturn = clsDB.MarkedInsert(m_Session.SS_ID, Result.O_ID, _
                              Result.Score, Result.R_ID, Result.D_ID, ReqID)
 
+            End If
+            If intReturn <> 0 Then
+                lblError.Text = clsDB.LastError
+                lblError.Visible = True
+                Exit Sub
             End If
         End If
 
