@@ -226,6 +226,11 @@ Partial Public Class SideBySideOne
         lngRetVal = objPMFRDB.MarkedInsert(thisSession.SS_ID, _
                                         thisResult.O_ID, _
                                         thisResult.Score, thisResult.R_ID, thisResult.D_ID, strError)
+        If lngRetVal <> 0 Then
+            lblError.Text = strError
+            lblError.Visible = True
+            Exit Sub
+        End If
         thisResultList.ReQueryNeeded = True
 
         thisResultList = thisSession.GetCombinedResults(5)
