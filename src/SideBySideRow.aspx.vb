@@ -183,6 +183,7 @@ ProcError:
         If m_ResultList.Count = 0 Then
 
             ResultImage.ImageUrl = m_BlackImage
+            cellStatus.Text = ""
 
         Else
 
@@ -492,6 +493,10 @@ ProcError:
             Position = m_ResultList.DisplayPosition
             Score = m_Result.Score
             Result = oFRDB.MarkedInsert(m_Session.SS_ID, m_Result.O_ID, Score, m_Result.R_ID, m_Result.D_ID, LastError)
+            If Result <> 0 Then
+                lblError.Text = LastError
+                lblError.Visible = True
+            End If
 
         End If
         m_Session.GetCombinedResults(5).ReQueryNeeded = True
@@ -612,9 +617,14 @@ ProcError:
         m_Result = m_ResultList.Item(m_ResultList.DisplayPosition)
 
         If (m_Result Is Nothing) = False Then
-            ' The image is removed from the database first and then from the session object.
+            ' The image is removed from the database first and then, if that succeeded, from the session object.
             Result = oFRDB.RemoveImage(m_Session.SS_ID, m_Result.O_ID)
-            m_Session.RemoveByOID(m_Result.O_ID)
+            If Result = 0 Then
+                m_Session.RemoveByOID(m_Result.O_ID)
+            Else
+                lblError.Text = oFRDB.LastError
+                lblError.Visible = True
+            End If
         End If
 
         ' This runs even when nothing was removed, so the status text and the position are
