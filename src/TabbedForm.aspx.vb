@@ -342,9 +342,9 @@ gotDBLevel:
         Dim FSTagCount As Integer
 
         If ScreenType = "UniversalRetrieve" Then
-            RetVal = oPMFieldSecurityDB.RetrieveForUser(Session("U_ID"), D_ID, FS_TagList, FS_FlagsList, FSTagCount)
+            RetVal = oPMFieldSecurityDB.RetrieveForUser(Session("U_ID"), oDBLevel.D_ID, FS_TagList, FS_FlagsList, FSTagCount)
         Else
-            RetVal = oPMFieldSecurityDB.RetrieveForUserRec(Session("U_ID"), D_ID, R_ID, FS_TagList, FS_FlagsList, FSTagCount)
+            RetVal = oPMFieldSecurityDB.RetrieveForUserRec(Session("U_ID"), oDBLevel.D_ID, oDBLevel.R_ID, FS_TagList, FS_FlagsList, FSTagCount)
         End If
 
         If RetVal = 0 Then
