@@ -257,8 +257,7 @@ Public Class VideoFrame
         ' The SS_ID goes into the request file and query string without brackets.
         sCastToSS_ID = modGUID.StripBrackets(objSession.SS_ID)
         sClient_Id = Session.SessionID
-        ' "hh" is a 12-hour clock, so 13:05 and 01:05 both give 01.
-        sDateTime = Format$(Now, "yyyyMMddhhmmss")
+        sDateTime = Format$(Now, "yyyyMMddHHmmss")
         'NOTE:  The syntax below for VideoFrameGrabber element CAPTURES THE FRAMES UNTIL THE EDGE PC RUNS OUT OF MEMORY.  MUST BE SENT TO EDGE PROG BY USER.
         uriPmxenCommunicationPath = New Uri(Request.Url.GetLeftPart(UriPartial.Authority) & Request.ApplicationPath)
         ' The helper posts frames to ProbeInsert.asmx under this same application, built from the
@@ -280,6 +279,10 @@ Public Class VideoFrame
             .DBPassword = CStr(Me.Session.Item("DBPassword"))
         End With
         lError = objPMFRDB.EnchanceInsert(sClient_Id)
+        If lError <> 0 Then
+            m_LastError = objPMFRDB.LastError
+            Exit Function
+        End If
 
         Session("Enhancing") = ""
         ' The Prefix passed to Enhancements is this same name, ASP.NET session id plus timestamp,
@@ -287,7 +290,11 @@ Public Class VideoFrame
         sName = sClient_Id & sDateTime
         sPrefix = "xml/" & sName & ".dwfr"
         sXmlPath = Server.MapPath(sPrefix)
-        Call WriteFileText(sXmlPath, sContent, sMsg)
+        lError = WriteFileText(sXmlPath, sContent, sMsg)
+        If lError <> 0 Then
+            m_LastError = sMsg
+            Exit Function
+        End If
 
         ' Set before the redirect so Page_Load stops on return.
         Cont = False
