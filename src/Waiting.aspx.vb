@@ -81,6 +81,7 @@ Public Class Waiting
         Exit Sub
 
 LocalError:
+        If TypeOf Err.GetException() Is System.Threading.ThreadAbortException Then Exit Sub
         Throw New Exception("Waiting.aspx Page_Load error:  " & Err.Number & " : " & Err.Description)
     End Sub
 
