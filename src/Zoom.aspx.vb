@@ -107,7 +107,7 @@ Public Class Zoom
         End If
 
         Dim strPageType As String = Request.QueryString("PageType")
-        Dim sSMID As String
+        Dim sSMID As String = "0"
 
         ' In any other mode the click leaves the page as it is.
         If DBLevel IsNot Nothing AndAlso (DBLevel.ReturnPage = "Lineup" And strPageType <> "DataImage") Then
@@ -167,7 +167,15 @@ Public Class Zoom
     End Sub
 
     Private Sub btnReset_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReset.Click
-        fullimg.Height = 450
+        If Session("ScreenWidth") > 1890 Then
+            fullimg.Height = 635
+        ElseIf Session("ScreenWidth") > 1500 Then
+            fullimg.Height = 599
+        ElseIf Session("ScreenWidth") > 1100 Then
+            fullimg.Height = 527
+        Else
+            fullimg.Height = 450
+        End If
     End Sub
 End Class
 
