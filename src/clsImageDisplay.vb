@@ -193,9 +193,9 @@ Public Class clsImageDisplay
         l_Contrast <> 0 Or _
         l_Mirror > 0 Then
 
-            ' Chr(47) is "/". The edit values are joined without separators. Example: O_ID "abc",
-            ' view 0, rotation 90, X 10, others 0 gives "images/abc.0.9010000000.JPG".
-            l_FullO_ID_Loc = "images" & Chr(47) & O_ID & "." & l_View & "." & l_Rotation & l_X & l_Y & l_Width & l_Height & l_Brightness & l_Contrast & l_Mirror & ".JPG"
+            ' Chr(47) is "/". The edit values are joined with "_" separators. Example: O_ID "abc",
+            ' view 0, rotation 90, X 10, others 0 gives "images/abc.0.90_10_0_0_0_0_0_0.JPG".
+            l_FullO_ID_Loc = "images" & Chr(47) & O_ID & "." & l_View & "." & l_Rotation & "_" & l_X & "_" & l_Y & "_" & l_Width & "_" & l_Height & "_" & l_Brightness & "_" & l_Contrast & "_" & l_Mirror & ".JPG"
         Else
             ' Unedited images share one file per id and view, e.g. "images/abc.1.JPG".
             l_FullO_ID_Loc = "images" & Chr(47) & O_ID & "." & l_View & ".JPG"
