@@ -19,6 +19,7 @@ Module modFileFunctions
 
 ErrorHandler:
     ErrorMsg = "WriteFile('" & sPath & "') failed. " & Err.Description
+    If oFileStream IsNot Nothing Then oFileStream.Close()
 
     Exit Function
   End Function
