@@ -141,10 +141,12 @@ ErrorHandler:
     bReturn = PMBitmap_Edit.clsBitmapFilter.Brightness(Bitmap, Brightness)
     If bReturn = False Then
       ErrorMsg = "Error applying brightness value."
+      Bitmap.Dispose()
       Exit Function
     End If
     NewImageStream = New System.IO.MemoryStream
     Bitmap.Save(NewImageStream, ImageFormat.Jpeg)
+    Bitmap.Dispose()
 
     Return (DB.gnSuccess)
 
@@ -165,10 +167,12 @@ ErrorHandler:
     bReturn = PMBitmap_Edit.clsBitmapFilter.Contrast(Bitmap, Contrast8)
     If bReturn = False Then
       ErrorMsg = "Error applying contrast value."
+      Bitmap.Dispose()
       Exit Function
     End If
     NewImageStream = New System.IO.MemoryStream
     Bitmap.Save(NewImageStream, ImageFormat.Jpeg)
+    Bitmap.Dispose()
 
     Return (DB.gnSuccess)
 
@@ -265,6 +269,7 @@ ErrorHandler:
     ' The source region is stretched to fill the whole target, so its shape is kept only when it
     ' already matches.
     oGraphics.DrawImage(Image, targetRect, iTargetX, iTargetY, iSourceWidth, iSourceHeight, GraphicsUnit.Pixel)
+    oGraphics.Dispose()
 
     NewImage = oTargetBmp
 
@@ -298,9 +303,11 @@ ErrorHandler:
       Dim ImageCallBack As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
       Dim thumbnail As System.Drawing.Image = img.GetThumbnailImage(100, 125, ImageCallBack, IntPtr.Zero)
       thumbnail.Save(oOutput, System.Drawing.Imaging.ImageFormat.Jpeg)
+      thumbnail.Dispose()
     Else
       img.Save(oOutput, System.Drawing.Imaging.ImageFormat.Jpeg)
     End If
+    img.Dispose()
 
     ThumbImage = oOutput.ToArray()
 
