@@ -35,7 +35,7 @@ Module modSearch
         ' When SearchID is 0 at this point, a new search is created under Top_D_ID and its ID
         ' comes back through SearchID.
         If SearchID = 0 Then
-            SearchDB.Create(Top_D_ID, SearchID)
+            status = SearchDB.Create(Top_D_ID, SearchID)
             If status <> 0 Then
                 ErrorMsg = SearchDB.LastError
                 Exit Function
