@@ -53,6 +53,11 @@ Module modTranslate
 		For i = 0 To Page.Controls.Count - 1
 			If Page.Controls(i).HasControls Then
 				Ret = TranslateControls(Translate, Page.Controls(i), LanguageCode, LastError)
+
+				If Ret <> 0 Then
+					TranslatePage = 1
+					Exit Function
+				End If
 			End If
 		Next
 
