@@ -68,6 +68,7 @@ Module modXMLGeneration
 		DataNodeCount = (UBound(Data) + 1) \ ColumnCount
 
 		' The columns from Parent_R_ID onward, or from the first Nothing, are left out of the XML.
+		IncludeCounter = -1
 		For i = 0 To UBound(Columns)
 			If Columns(i) = "Parent_R_ID" Or Columns(i) Is Nothing Then
 				IncludeCounter = i
@@ -76,7 +77,7 @@ Module modXMLGeneration
 		Next
 
 		' When no column stops the scan, every column is included.
-		If IncludeCounter = 0 Then IncludeCounter = UBound(Columns) + 1
+		If IncludeCounter = -1 Then IncludeCounter = UBound(Columns) + 1
 
 		'This is for the xml heading
 		objDeclaration = XMLDoc.CreateXmlDeclaration("1.0", Nothing, Nothing)
