@@ -137,6 +137,12 @@ Public Class CompareTests
                 Assert.Equal("same scar", oFields("txtGalleryAnnotations"))
                 Assert.Equal("58", oFields("txtProbeRightEyeX"))
                 Assert.Equal("91", oFields("txtProbeLeftEyeY"))
+
+                ' eyes moved with no annotation drawn
+                oClient.PostBack(New Dictionary(Of String, String) From {
+                    {"txtChartOKCancel", "OK"}, {"txtProbeAnnotations", ""}, {"txtGalleryAnnotations", ""},
+                    {"txtProbeRightEyeX", "60"}, {"txtProbeRightEyeY", "90"}, {"txtProbeLeftEyeX", "102"}, {"txtProbeLeftEyeY", "91"}}, Follow:=False)
+                Assert.Equal("60", oClient.Get(sUrl).FormFields()("txtProbeRightEyeX"))
             Finally
                 oClient.LogOff()
             End Try

@@ -173,6 +173,9 @@ Public Class LineupTests
                 Assert.Equal("1", ImageAttribute(oPage, 1, "candidate"))
                 ' the similar images of the candidate fill the review panel
                 Assert.Contains(Face3, Slots(oClient.Get("Review.aspx")))
+                ' a lineup from a second result adds that record after the first
+                oClient.Get("LineupDisplay.aspx?R_ID=00000000-0000-0000-0005-000000000001&D_ID=" & Mugshots & "&O_ID=00000000-0000-0000-0006-000000000001")
+                Assert.Equal(New String() {Face3, Face1}, Slots(oClient.Get("LineupImages.aspx")).Take(2).ToArray())
             Finally
                 oClient.LogOff()
             End Try
@@ -189,7 +192,12 @@ Public Class LineupTests
                 oClient.Get("Lineup.aspx?Mode=0")
                 Dim oPage As SitePage = oClient.PostBack(EventTarget:="AddToLineup")
                 Assert.Equal("/InsertFace.aspx", oPage.Url.AbsolutePath)
-                oPage = oClient.PostFile("txtFilename", File.ReadAllBytes(Path.Combine(Root(), "db", "images", "face4.jpg")), "image/jpeg", "btnOk", Follow:=True)
+                ' a PNG, sent with the PNG type
+                Dim oPng As New MemoryStream()
+                Using oFace As Image = Image.FromFile(Path.Combine(Root(), "db", "images", "face4.jpg"))
+                    oFace.Save(oPng, ImageFormat.Png)
+                End Using
+                oPage = oClient.PostFile("txtFilename", oPng.ToArray(), "image/png", "btnOk", Follow:=True)
                 Assert.Equal("/Lineup.aspx", oPage.Url.AbsolutePath)
                 Dim oSlots As List(Of String) = Slots(oClient.Get("LineupImages.aspx"))
                 Assert.Equal(Face1, oSlots(0))

@@ -141,6 +141,10 @@ Public Class ProbesTests
                 Dim oPage As SitePage = oClient.PostFile("txtFilename", Encoding.ASCII.GetBytes("not an image"), "text/plain", "btnOk")
                 Assert.Equal(HttpStatusCode.OK, oPage.Status)
                 Assert.Equal("Not a valid image.", oPage.Text("lblError"))
+                ' bytes that are no image, sent as a JPEG
+                oPage = oClient.PostFile("txtFilename", Encoding.ASCII.GetBytes("not an image"), "image/jpeg", "btnOk")
+                Assert.Equal(HttpStatusCode.OK, oPage.Status)
+                Assert.Equal("Not a valid image.", oPage.Text("lblError"))
                 Assert.Equal(0, ProbeCount(sSS_ID))
             Finally
                 oClient.LogOff()

@@ -38,8 +38,8 @@ Public Class SearchTests
     End Function
 
     ''' <summary>Logs on and opens the search page.</summary>
-    Private Shared Function OpenSearch(ByVal Client As SiteClient) As SitePage
-        Client.LogOn("ADMIN", "admin")
+    Private Shared Function OpenSearch(ByVal Client As SiteClient, Optional ByVal Resolution As String = "1080,1920") As SitePage
+        Client.LogOn("ADMIN", "admin", Resolution)
         Dim oPage As SitePage = Client.Get("Search.aspx")
         Assert.Equal(HttpStatusCode.OK, oPage.Status)
         Assert.Equal(Mugshots, oPage.FormFields()("txttempD_ID"))
@@ -60,6 +60,18 @@ Public Class SearchTests
         Return Regex.Matches(Page.Html, "href=""DataImage\.aspx\?R_ID=([^&""]+)&(?:amp;)?D_ID=").Cast(Of Match)().
             Select(Function(m) m.Groups(1).Value.ToUpperInvariant()).ToList()
     End Function
+
+    <Fact>
+    Public Sub SearchFormIsShownOnAnEightHundredPixelScreen()
+        Using oClient As New SiteClient()
+            Try
+                Dim oPage As SitePage = OpenSearch(oClient, "600,800")
+                Assert.Matches("(?i)<iframe id=""frameForm""[^>]*height=""560""", oPage.Html)
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
 
     <Fact>
     Public Sub LastNameFindsExactlyTheSeededRecords()

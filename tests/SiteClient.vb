@@ -104,13 +104,13 @@ Public Class SiteClient
     End Function
 
     ''' <summary>Opens the start page (which starts the session) and fills in the logon form.</summary>
-    Public Function LogOn(ByVal UserName As String, ByVal Password As String) As SitePage
+    Public Function LogOn(ByVal UserName As String, ByVal Password As String, Optional ByVal Resolution As String = "1080,1920") As SitePage
         Me.Get("")
         Assert.EndsWith("/Logon.aspx", Page.Url.AbsolutePath)
         Return PostBack(New Dictionary(Of String, String) From {
             {"txtUserName", UserName},
             {"txtPassword", Password},
-            {"txtScreenResolution", "1080,1920"},
+            {"txtScreenResolution", Resolution},
             {"txtEdgePresent", "OFF"},
             {"lblHostName", "testhost"},
             {"lblLocalUserName", UserName},
