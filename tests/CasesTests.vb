@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 4's jobs through the running site: the case list, one case's workspace, sharing,
+''' The jobs through the running site: the case list, one case's workspace, sharing,
 ''' passwords and the probe pages. The seed (db/parts/cases.seed.sql) holds two cases of ADMIN
 ''' with two probes each, and the user CASEWORKER.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 7's jobs through the running site: a result beside its probe (one result, the row of a
+''' The jobs through the running site: a result beside its probe (one result, the row of a
 ''' probe's results, the combined results), the face compare, the chart and the linked images. The
 ''' case is the seeded "Comparison case" of ADMIN (db/parts/compare.seed.sql): a copy of SMITH JOHN's
 ''' face as probe, its results SMITH JOHN, HALL PETER, JONES MARY; a second probe, a copy of HALL PETER's

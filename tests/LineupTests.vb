@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issues 10, 11 and 16 through the running site: the lineup workspace (Lineup.aspx with its frames
+''' The lineup jobs through the running site: the lineup workspace (Lineup.aspx with its frames
 ''' Review.aspx and LineupImages.aspx), the lineup list, creating a lineup from a result, inserting
 ''' an uploaded face, the options, and editing lineup images (crop, face crop, zoom). A browser
 ''' loads the workspace's frames; the tests do the same, and post what the page's script posts.
@@ -119,7 +119,7 @@ Public Class LineupTests
         Return Client.PostBack(oFields)
     End Function
 
-    ' ---------------------------------------------------------------- issue 10: lineups
+    ' ---------------------------------------------------------------- lineups
 
     <Fact>
     Public Sub FoundCandidatesAreSavedListedReopenedAndDeleted()
@@ -232,7 +232,7 @@ Public Class LineupTests
         End Using
     End Sub
 
-    ' ---------------------------------------------------------------- issue 11: editing lineup images
+    ' ---------------------------------------------------------------- editing lineup images
 
     ''' <summary>The workspace with Face1 in the lineup's first slot, then Crop on it.</summary>
     Private Shared Function CropFirstImage(ByVal Client As SiteClient) As SitePage
@@ -332,7 +332,7 @@ Public Class LineupTests
         End Using
     End Sub
 
-    ' ---------------------------------------------------------------- issue 16: the face, saved lineups
+    ' ---------------------------------------------------------------- the face, saved lineups
 
     <Fact>
     Public Sub UseAsFaceOnAReviewImageShowsItWithEditFace()

@@ -5,7 +5,7 @@ Imports System.Xml.Linq
 ' The licence is shared by every session of the site: the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>Issue 2's jobs through the running site: start, registration check, logon and the licence.</summary>
+''' <summary>The jobs through the running site: start, registration check, logon and the licence.</summary>
 Public Class LogonTests
 
     Private Shared Sub AssertSentToSessions(ByVal Page As SitePage)

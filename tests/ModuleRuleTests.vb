@@ -1,4 +1,4 @@
-''' <summary>Issue 3: the rules of the shared modules and classes that the jobs rest on, called directly.</summary>
+''' <summary>The rules of the shared modules and classes that the jobs rest on, called directly.</summary>
 Public Class ModuleRuleTests
 
     Private Shared Function NewResult(ByVal O_ID As String) As clsResult

@@ -3,7 +3,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 12's jobs through the running site: Print.aspx as the callers open it, the layout list,
+''' The jobs through the running site: Print.aspx as the callers open it, the layout list,
 ''' the preview (PrintDisplay.aspx with Report.aspx), paging and Close. The lineup and the case that
 ''' the lineup and case pages would make are made here through the stand-ins, on the site's database.
 ''' </summary>

@@ -10,7 +10,7 @@ Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
 ''' <summary>
-''' Issue 5's jobs through the running site: probes uploaded, added from the gallery, from several
+''' The jobs through the running site: probes uploaded, added from the gallery, from several
 ''' files through the web service, edited, captured from video; the web service's methods as SOAP
 ''' posts; the hand-off to the desktop enhancement tool; pose correction and its wait page.
 ''' </summary>

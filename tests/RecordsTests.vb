@@ -4,7 +4,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 8's jobs through the running site: the record forms (TabbedForm), a record's data and images,
+''' The jobs through the running site: the record forms (TabbedForm), a record's data and images,
 ''' the image stream, related records, the map and data filters. The seed (db/parts/records.seed.sql)
 ''' gives SMITH JOHN two images, two arrests and an address, and a case whose probe has six results.
 ''' </summary>

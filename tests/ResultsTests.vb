@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 6's jobs through the running site: the face search of a case's probes, its results, the
+''' The jobs through the running site: the face search of a case's probes, its results, the
 ''' combined results, marks, removals and the watch list. The cases are ADMIN's sample cases of
 ''' db/parts/results.seed.sql: their probes are slightly changed copies of seeded faces, or a picture
 ''' that is no face.

@@ -3,7 +3,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 9's jobs through the running site: the criteria search of Search.aspx (run by
+''' The jobs through the running site: the criteria search of Search.aspx (run by
 ''' SearchSearching.aspx), the lineup search run by SearchMessage.aspx, the relational search of
 ''' SearchRelational.aspx, and the results' links to the record pages. The criteria are posted in
 ''' txttempXMLData as the search form's RetrieveSearchData packs them (record XML, see PMXML).
