@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Enhancements.aspx.vb" Inherits="FacialRecognition.Comment" %>
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Comment.aspx.vb" Inherits="FacialRecognition.Comment" %>
 <!DOCTYPE html>
 <html>
 <head>

@@ -1,4 +1,4 @@
-<%@ Control Language="C#" AutoEventWireup="false" CodeBehind="DataImage.aspx.vb" Inherits="FacialRecognition.DataDisplay" %>
+<%@ Control Language="C#" AutoEventWireup="false" CodeBehind="DataDisplay.ascx.vb" Inherits="FacialRecognition.DataDisplay" %>
 <table id="tblDataGrid" runat="server" class="tblDataGrid">
     <tr>
         <td><iframe id="data1" runat="server" class="recordFrame" frameborder="0"></iframe></td>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="DataImage.2.aspx.vb" Inherits="FacialRecognition.DataImage" %>
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="DataImage.aspx.vb" Inherits="FacialRecognition.DataImage" %>
 <!DOCTYPE html>
 <html>
 <head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Enhancements.2.aspx.vb" Inherits="FacialRecognition.Enhancements" %>
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="Enhancements.aspx.vb" Inherits="FacialRecognition.Enhancements" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
