@@ -496,7 +496,7 @@ Public Class DataRelationalList
         Dim ColData() As String
         Dim ColHidden() As Boolean
 
-        Dim NumCols As Long
+        Dim NumRows As Long
 
         Dim ErrorNumber As Integer
         Dim ErrorMessage As String
@@ -528,18 +528,17 @@ Public Class DataRelationalList
             Return 1
         End If
 
-        retval = RelRecordDB.RetrieveAllEx(Col, Data, NumCols)
+        retval = RelRecordDB.RetrieveAllEx(Col, Data, NumRows)
         If retval Then
             SetErrorMessage(RelRecordDB.LastError, True, ErrorMessage)
             Return 1
         End If
 
-        ' With no columns returned, Cols, ColData and ColSize stay Nothing and are stored that
+        ' With no records returned, Cols, ColData and ColSize stay Nothing and are stored that
         ' way. Page_Load then sees Data Is Nothing and shows "No relational results."
-        If NumCols > 0 Then
+        If NumRows > 0 Then
 
-            ' The fourth argument is used as the row count inside RelationalAdjustColumns.
-            retval = RelationalAdjustColumns(RelRecordDB, Col, Data, NumCols, Cols, ColData, ColSize)
+            retval = RelationalAdjustColumns(RelRecordDB, Col, Data, NumRows, Cols, ColData, ColSize)
             If retval <> 0 Then
                 SetErrorMessage("Unable to adjust relational columns.", True, ErrorMessage)
                 Return 1
