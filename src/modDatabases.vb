@@ -196,7 +196,7 @@ ERROR_HANDLER:
             End Select
         Next
 
-        '   determine if current user can view logs
+        '   determine if image views are logged
         dbLogAction = New PMLogActionDB.clsPMLogActionDB
         With dbLogAction
             .DSN = DSN
@@ -207,7 +207,7 @@ ERROR_HANDLER:
         UserRights.LogViewing = False
         lStatus = dbLogAction.Retrieve("ObjectView", Columns, Data, iRows)
         If lStatus = 0 And iRows > 0 Then
-            '   user can view logs
+            '   image views are logged
             UserRights.LogViewing = True
         End If
 
