@@ -271,7 +271,6 @@ Public Class InsertFace
             lineupimage.Mirror = 0
             lineupimage.Brightness = 0
             lineupimage.ManipulatedO_ID = ""
-            lineupimage.InsertedO_ID = O_ID
             'OCI_ID is not reset, to keep track of the original position for reordering of the collection.
             If Inserted = False Then
                 lineupimage.InsertedO_ID = ""

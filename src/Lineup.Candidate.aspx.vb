@@ -119,7 +119,6 @@ Partial Public Class Lineup
         oImage.Mirror = 0
         oImage.Brightness = 0
         oImage.ManipulatedO_ID = ""
-        oImage.InsertedO_ID = sBracedO_ID
         oImage.InsertedO_ID = ""
 
         ' The braced id and the panel name are passed to the page as "{id},Lineup".

@@ -99,7 +99,6 @@ Partial Public Class Probe
                         Exit Sub
                     End Try
 
-                    Dim img As Image = tmpImg
                     Dim guid As System.Guid = System.Guid.NewGuid()
                     ' A new GUID per upload keeps concurrent uploads from sharing a file name. The
                     ' BMP copy reuses the same GUID.
