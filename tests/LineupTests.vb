@@ -192,17 +192,23 @@ Public Class LineupTests
                 oClient.Get("Lineup.aspx?Mode=0")
                 Dim oPage As SitePage = oClient.PostBack(EventTarget:="AddToLineup")
                 Assert.Equal("/InsertFace.aspx", oPage.Url.AbsolutePath)
-                ' a PNG, sent with the PNG type
-                Dim oPng As New MemoryStream()
-                Using oFace As Image = Image.FromFile(Path.Combine(Root(), "db", "images", "face4.jpg"))
-                    oFace.Save(oPng, ImageFormat.Png)
-                End Using
-                oPage = oClient.PostFile("txtFilename", oPng.ToArray(), "image/png", "btnOk", Follow:=True)
+                oPage = oClient.PostFile("txtFilename", File.ReadAllBytes(Path.Combine(Root(), "db", "images", "face4.jpg")), "image/jpeg", "btnOk", Follow:=True)
                 Assert.Equal("/Lineup.aspx", oPage.Url.AbsolutePath)
                 Dim oSlots As List(Of String) = Slots(oClient.Get("LineupImages.aspx"))
                 Assert.Equal(Face1, oSlots(0))
                 Assert.Matches("^\{?[0-9A-F-]{36}\}?$", oSlots(1))
                 Assert.Equal(1L, CLng(Cell("SELECT count(*) FROM objects WHERE ""O_ID"" = CAST(? AS uuid) AND ""R_ID"" IS NULL", oSlots(1).Trim("{"c, "}"c))))
+
+                ' a PNG, sent with the PNG type, goes to the next position
+                Dim oPng As New MemoryStream()
+                Using oFace As Image = Image.FromFile(Path.Combine(Root(), "db", "images", "face4.jpg"))
+                    oFace.Save(oPng, ImageFormat.Png)
+                End Using
+                oClient.Get("Lineup.aspx?Mode=0")
+                oClient.PostBack(EventTarget:="AddToLineup")
+                oPage = oClient.PostFile("txtFilename", oPng.ToArray(), "image/png", "btnOk", Follow:=True)
+                Assert.Equal("/Lineup.aspx", oPage.Url.AbsolutePath)
+                Assert.Matches("^\{?[0-9A-F-]{36}\}?$", Slots(oClient.Get("LineupImages.aspx"))(2))
             Finally
                 oClient.LogOff()
             End Try
