@@ -311,7 +311,7 @@ ErrHandler:
         FullFilename = Server.MapPath(RelativeFilename)
 
         WriteFileText(FullFilename, XMLFilename, WriteError)
-        If Not System.IO.File.Exists(FullFilename) Then
+        If Len(WriteError) > 0 Then
             m_LastError = "CompareForEdge failed. " & WriteError
             Exit Function
         End If

@@ -612,7 +612,7 @@ SearchError:
                 For NumColumns = 1 To SResult.FieldVals.Count
 
                     FieldVal = SResult.FieldVals.Item(NumColumns)
-                    Cell1.Text = Cell1.Text + "<br/><span class=""spanWhite"">" + HttpUtility.HtmlEncode(Trim(FieldVal.Prompt + " " + FieldVal.FieldVal)) + "</span>"
+                    Cell1.Text = Cell1.Text + "<br/><span class=""spanWhite"">" + Server.HtmlEncode(Trim(FieldVal.Prompt + " " + FieldVal.FieldVal)) + "</span>"
                 Next
 
                 'add links for viewing searched info

@@ -617,7 +617,8 @@ ProcError:
         m_Result = m_ResultList.Item(m_ResultList.DisplayPosition)
 
         If (m_Result Is Nothing) = False Then
-            ' The image is removed from the database first and then, if that succeeded, from the session object.
+            ' The image is removed from the database first and then, if that succeeded, from the session
+            ' object.
             Result = oFRDB.RemoveImage(m_Session.SS_ID, m_Result.O_ID)
             If Result = 0 Then
                 m_Session.RemoveByOID(m_Result.O_ID)
