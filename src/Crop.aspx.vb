@@ -29,6 +29,12 @@ Public Class Crop
                     Exit Sub
                 End If
 
+                'Only a user allowed to modify images may store the edited image
+                If Not CType(Session("UserRights"), clsUserRights).ImageModify Then
+                    SetErrorMessage("Your account is not allowed to modify images.", True)
+                    Exit Sub
+                End If
+
                 'Get the image from the html control and save it
                 oPanelInfo.SaveNeeded = True
 
@@ -1149,7 +1155,7 @@ ErrorHandler:
         'Determine if the image is an insert or update operation in the database
         If Len(oImage.ManipulatedO_ID) > 0 Then
             'Update operation
-            bInsertOperation = True
+            bInsertOperation = False
             strSaveProcessString = "Calling MUGObjectDB.Replace ... "
             lRetVal = oMUGObjectDB.Replace(abytThumbnail, oImage.ManipulatedO_ID)
             If lRetVal <> 0 Then
@@ -1157,7 +1163,7 @@ ErrorHandler:
                 Return lFnReturnError
             End If
         Else
-            bInsertOperation = False
+            bInsertOperation = True
             'Insert opeation
             strSaveProcessString = "Calling MUGObjectDB.InsertLl ... "
             lRetVal = oMUGObjectDB.InsertLlNoSecurity( _

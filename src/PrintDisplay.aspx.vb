@@ -254,6 +254,7 @@ SetReportData_Error:
         PrintIndex = Request.QueryString("PrintIndex")
         ' A missing PrintIndex sends the user back without preparing a report.
         If Len(PrintIndex) <= 0 Then
+            GetPrintState()
             ReturnToCaller()
             Exit Sub
         End If
@@ -424,13 +425,21 @@ PrintReport_Error:
             m_ReportData.Print_Offset = m_ReportData.Print_Offset + m_ReportData.Print_NumPerPage
         End If
 
-        lRetVal = PrintReport()
+        If m_ReportData.PrintRec.FormatCode = "ReportingServices" Then
+            lRetVal = PrintReportingServices()
+        Else
+            lRetVal = PrintReport()
+        End If
         If lRetVal <> 0 Then
             SetErrorMessage(m_LastError, False)
             Exit Sub
         End If
         SetButtons()
-        framePrint.Attributes.Add("src", "./Report.aspx")
+        If m_ReportData.PrintRec.FormatCode = "ReportingServices" Then
+            framePrint.Attributes.Add("src", ReportingServicesFrame())
+        Else
+            framePrint.Attributes.Add("src", "./Report.aspx")
+        End If
     End Sub
 
     Private Sub btnPrevious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrevious.Click
@@ -447,13 +456,21 @@ PrintReport_Error:
             End If
         End If
 
-        lRetVal = PrintReport()
+        If m_ReportData.PrintRec.FormatCode = "ReportingServices" Then
+            lRetVal = PrintReportingServices()
+        Else
+            lRetVal = PrintReport()
+        End If
         If lRetVal <> 0 Then
             SetErrorMessage(m_LastError, False)
             Exit Sub
         End If
         SetButtons()
-        framePrint.Attributes.Add("src", "./Report.aspx")
+        If m_ReportData.PrintRec.FormatCode = "ReportingServices" Then
+            framePrint.Attributes.Add("src", ReportingServicesFrame())
+        Else
+            framePrint.Attributes.Add("src", "./Report.aspx")
+        End If
     End Sub
 
     ''' <summary>
@@ -576,6 +593,7 @@ PrintReport_Error:
         iOffset = m_ReportData.Print_Offset
         iNumberPerPage = m_ReportData.Print_NumPerPage
         sReportId = m_ReportData.ReportId
+        GetPrintState()
         sO_ID1 = m_PrintState.O_ID1
         sD_ID = m_PrintState.D_ID
         sR_ID = m_PrintState.R_ID

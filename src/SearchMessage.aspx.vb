@@ -640,10 +640,10 @@ ErrHandler:
     ''' </summary>
     ''' --------------------------------------------------------------------------------
     Private Sub Fill_SearchArrays(ByVal Columns() As String, ByVal Data() As String, ByVal R_IDIndex As Integer, ByVal Rows As Integer, ByVal RecordDB As PMRecordDB.clsPMRecordDB)
-        ' Fixed size of 25 slots, indexed by source column position.
-        Dim BaseCols(24) As String
-        Dim BaseColSize(24) As String
-        Dim BaseColDataType(24) As String
+        ' One slot per source column, indexed by source column position.
+        Dim BaseCols(UBound(Columns)) As String
+        Dim BaseColSize(UBound(Columns)) As String
+        Dim BaseColDataType(UBound(Columns)) As String
         Dim BaseData() As String
         Dim Indir(25) As Integer
         Dim PromptOK As Boolean
@@ -716,11 +716,11 @@ ErrHandler:
             Cnt1 = 0
             Cnt2 = 0
             Do While Cnt1 < Rows
-                ' BaseData grows 25 slots at a time while it is smaller than Data.
+                ' BaseData grows one row of source columns at a time while it is smaller than Data.
                 If BaseData Is Nothing Then
-                    ReDim BaseData(24)
+                    ReDim BaseData(UBound(Columns))
                 ElseIf BaseData.GetUpperBound(0) < Data.GetUpperBound(0) Then
-                    ReDim Preserve BaseData(UBound(BaseData) + 25)
+                    ReDim Preserve BaseData(UBound(BaseData) + UBound(Columns) + 1)
                 End If
                 ' Row Cnt1 starts at Cnt1 times UBound(Columns), the same stride the searches used
                 ' to fill Data.

@@ -1426,11 +1426,14 @@ lRetrieve_Link:
                 Image.Status = "None"
                 TempLineup.Add(Image,
                                CStr(Image.Position))
+            Else
+                TempLineup.Add(Image,
+                               CStr(Image.Position))
             End If
         Next Image
 
-        ' The replacement holds only the images inserted in this pass. When nothing was inserted,
-        ' the old collection is kept, including any entries still marked "Delete".
+        ' The replacement holds the images inserted in this pass and those left as stored. When
+        ' there are none, the old collection is kept, including any entries still marked "Delete".
         If TempLineup.Count > 0 Then
             PanelInfo.ImageCollection = TempLineup
         End If
@@ -2181,7 +2184,7 @@ lRetrieveLineupByOC_ID:
 
         Counter = 0
 
-        ReDim Image(BinaryImageData.Length / 2)
+        ReDim Image(BinaryImageData.Length \ 2 - 1)
 
         ' The input is read as pairs of hex digits, and the "&H" prefix lets CByte parse them.
         ' "0AFF" gives 10 and 255. There is no handler, so an invalid pair raises to the caller.
@@ -2384,7 +2387,7 @@ lGetIndexServerPage:
                 If FoundMatch = True Then
                     Image.O_ID = Data(PanelInfo.CSO_IDIndex)
                     Image.Position = ImagePosCount
-                    Image.ImageCategory = Data(ImageCategoryIndex)
+                    Image.ImageCategory = Data(PanelInfo.CSImageCategoryIndex)
                     PanelInfo.ImageCollection.Add(Image, CStr(Image.Position))
                 Else
                     Exit For

@@ -404,6 +404,45 @@ Public Class LineupTests
     End Sub
 
     <Fact>
+    Public Sub SavingOnPageTwoKeepsTheImagesOfPageOne()
+        Using oClient As New SiteClient()
+            Try
+                LogOnWithCase(oClient)
+                Workspace(oClient)
+                Dim oSix As List(Of String) = Enumerable.Range(1, 6).Select(Function(n) "{00000000-0000-0000-0006-00000000000" & n & "}").ToList()
+                FillLineup(oClient, oSix)
+                oClient.PostBack(Fields("txtLineupImagesInfo", LineupInfo(6, oSix), "btnNext.x", "1", "btnNext.y", "1"))
+                Dim sPageTwo As String = LineupInfo(6, {"{00000000-0000-0000-0006-000000000007}"})
+                Assert.Equal("Saved", oClient.PostBack(Fields("txtLineupImagesInfo", sPageTwo, "btnSave.x", "1", "btnSave.y", "1")).Text("lblStatus"))
+                ' a second save, still on page two
+                oClient.PostBack(Fields("txtLineupImagesInfo", sPageTwo, "btnSave.x", "1", "btnSave.y", "1"))
+                Dim oPage As SitePage = oClient.PostBack(Fields("txtLineupImagesInfo", sPageTwo, "btnPrevious.x", "1", "btnPrevious.y", "1"))
+                Assert.Equal(oSix, Slots(oPage))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UserWithoutImageModifyCannotStoreAnEditedImage()
+        Using oClient As New SiteClient()
+            Try
+                LogOnWithCase(oClient, "VIEWER", "viewer")
+                CropFirstImage(oClient)
+                Dim nObjects As Long = CLng(Cell("SELECT count(*) FROM objects"))
+                Dim oPage As SitePage = oClient.PostBack(Fields("txtImgManipulateOKCancel", "OK",
+                                                                "txtImageData", ToHex(File.ReadAllBytes(Path.Combine(Root(), "db", "images", "face4.jpg")))))
+                Assert.Equal("/Crop.aspx", oPage.Url.AbsolutePath)
+                Assert.Equal("Your account is not allowed to modify images.", oPage.Text("lblError"))
+                Assert.Equal(nObjects, CLng(Cell("SELECT count(*) FROM objects")))
+            Finally
+                oClient.LogOff()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ZoomWithoutASelectedImageSaysSo()
         Using oClient As New SiteClient()
             Try

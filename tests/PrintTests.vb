@@ -195,6 +195,9 @@ Public Class PrintTests
                 ' Return goes back to the record
                 oPage = oClient.PostBack(New Dictionary(Of String, String) From {{"btnReturn", "Return"}}, Follow:=False)
                 Assert.Equal("/DataImage.aspx?R_ID=" & SmithJohn & "&D_ID=" & Mugshots & "&ReturnPage=Search", oPage.Location.PathAndQuery)
+                ' so does the preview opened without a layout
+                oPage = oClient.Get("PrintDisplay.aspx", Follow:=False)
+                Assert.Equal("/DataImage.aspx?R_ID=" & SmithJohn & "&D_ID=" & Mugshots & "&ReturnPage=Search", oPage.Location.PathAndQuery)
             Finally
                 oClient.LogOff()
             End Try
