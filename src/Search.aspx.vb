@@ -95,7 +95,7 @@ Partial Public Class Search
                 iFormHeight = 560
             End If
 
-            ' increase width & height of 1024 screen
+            ' QA 8401 increase width & height of 1024 screen
             If scrWidth > 1100 Then
                 iFormWidth = scrWidth * 0.46
                 iFormHeight = scrHeight * 0.89

@@ -31,6 +31,7 @@ Partial Public Class SharedSessions
             'Logo
             Logo.Src = Session("Logo")
             'Disable the close functionality
+            'SCR 40926
             If Session("CloseDisable") = "ON" Then
                 btnClose.Enabled = False
             End If
